@@ -30,8 +30,8 @@ Public Class AcceptCalendar
 
     Public Sub New(ByRef txtDateInput As ControlBasisTextbox _
                  , ByRef frmOwner As FormBasis _
-                 , ByRef strFormatJP As String _
-                 , ByRef enmFormatJPEra As EraNameTextKind _
+                 , Optional ByRef strFormatJP As String = "" _
+                 , Optional ByRef enmFormatJPEra As EraNameTextKind = EraNameTextKind.NORMAL _
             )
         mTextbox = txtDateInput
         mGridCell = Nothing
@@ -42,8 +42,8 @@ Public Class AcceptCalendar
     End Sub
     Public Sub New(ByRef celDateInput As DataGridViewCell _
                  , ByRef frmOwner As FormBasis _
-                 , ByRef strFormatJP As String _
-                 , ByRef enmFormatJPEra As EraNameTextKind _
+                 , Optional ByRef strFormatJP As String = "" _
+                 , Optional ByRef enmFormatJPEra As EraNameTextKind = EraNameTextKind.NORMAL _
             )
         mTextbox = Nothing
         mGridCell = celDateInput

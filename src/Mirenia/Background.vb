@@ -467,7 +467,7 @@ Public Class Background
         frmContents.Show(AppGlobal.BackRef)
 
         ' Lets pending messages run so the new form is on screen before Activate and Focus.
-        My.Application.DoEvents()
+        Application.DoEvents()
         frmContents.Activate()
         frmContents.Focus()
         Me.Cursor = Cursors.Default

@@ -296,6 +296,7 @@ Public MustInherit Class C連携ツールデータbase
             objDR = Await データ抽出CAsync(sql, 300)
             logSql("", False)
             If objDR Is Nothing Then
+                ret.hasError = True
                 ret.message = "必須チェック用データ抽出でエラーが発生しました。"
                 ret.ex = 発生例外
                 ret.sql = 実行SQL
@@ -372,11 +373,12 @@ Public MustInherit Class C連携ツールデータbase
         Dim cnt As Integer = 0
 
         Try
-            For Each sql In listSql
+            For Each sql As String In listSql
                 logSql(sql, True)
                 objDR = Await データ抽出CAsync(sql, 300)
                 logSql("", False)
                 If objDR Is Nothing Then
+                    ret.hasError = True
                     ret.message = "重複チェック用データ抽出でエラーが発生しました。"
                     ret.ex = 発生例外
                     ret.sql = 実行SQL

@@ -67,31 +67,31 @@ Public Class C連携ツールデータm選挙
             str項目別エラー(eCols.選挙種別).bln項目コード未登録 = True
             blnError = True
         End If
-        If CDB.NullToFalse(objDR("公示告示日IsDate")) = False Then
+        If CDB.NullAsDate(objDR("公示告示日IsDate")) = #1800/1/2# Then
             str項目別エラー(eCols.公示告示日).bln日付形式不一致 = True
             blnError = True
         End If
-        If CDB.NullToFalse(objDR("名簿登録基準日IsDate")) = False Then
+        If CDB.NullAsDate(objDR("名簿登録基準日IsDate")) = #1800/1/2# Then
             str項目別エラー(eCols.名簿登録基準日).bln日付形式不一致 = True
             blnError = True
         End If
-        If CDB.NullToFalse(objDR("期日前投票開始年月日IsDate")) = False Then
+        If CDB.NullAsDate(objDR("期日前投票開始年月日IsDate")) = #1800/1/2# Then
             str項目別エラー(eCols.期日前投票開始年月日).bln日付形式不一致 = True
             blnError = True
         End If
-        If CDB.NullToFalse(objDR("不在者投票交付開始年月日IsDate")) = False Then
+        If CDB.NullAsDate(objDR("不在者投票交付開始年月日IsDate")) = #1800/1/2# Then
             str項目別エラー(eCols.不在者投票交付開始年月日).bln日付形式不一致 = True
             blnError = True
         End If
-        If CDB.NullToFalse(objDR("不在者投票交付終了年月日IsDate")) = False Then
+        If CDB.NullAsDate(objDR("不在者投票交付終了年月日IsDate")) = #1800/1/2# Then
             str項目別エラー(eCols.不在者投票交付終了年月日).bln日付形式不一致 = True
             blnError = True
         End If
-        If CDB.NullToFalse(objDR("在外選挙交付開始年月日IsDate")) = False Then
+        If CDB.NullAsDate(objDR("在外選挙交付開始年月日IsDate")) = #1800/1/2# Then
             str項目別エラー(eCols.在外選挙交付開始年月日).bln日付形式不一致 = True
             blnError = True
         End If
-        If CDB.NullToFalse(objDR("不在者投票受理開始年月日IsDate")) = False Then
+        If CDB.NullAsDate(objDR("不在者投票受理開始年月日IsDate")) = #1800/1/2# Then
             str項目別エラー(eCols.不在者投票受理開始年月日).bln日付形式不一致 = True
             blnError = True
         End If

@@ -161,16 +161,16 @@ Public Class C連携ツールデータt投票
             blnRet = True
         End If
 
-        If objDR.Item(eLCols.不在者投票_交付日_ok.ToString).ToString = cInvalidDateD Then
+        If CDB.NullAsDate(objDR.Item(eLCols.不在者投票_交付日_ok.ToString)) = CDate(cInvalidDateD) Then
             str項目別エラー(eCols.不在者投票_交付日).bln日付形式不一致 = True
             blnRet = True
         End If
-        If objDR.Item(eLCols.不在者投票_受理日_ok.ToString).ToString = cInvalidDateD Then
+        If CDB.NullAsDate(objDR.Item(eLCols.不在者投票_受理日_ok.ToString)) = CDate(cInvalidDateD) Then
             str項目別エラー(eCols.不在者投票_受理日).bln日付形式不一致 = True
             blnRet = True
         End If
 
-        If objDR.Item(eLCols.期日前投票_投票日_ok.ToString).ToString = cInvalidDateD Then
+        If CDB.NullAsDate(objDR.Item(eLCols.期日前投票_投票日_ok.ToString)) = CDate(cInvalidDateD) Then
             str項目別エラー(eCols.期日前投票_投票日).bln日付形式不一致 = True
             blnRet = True
         End If

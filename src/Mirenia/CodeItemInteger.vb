@@ -25,11 +25,11 @@ Public Class CodeItemInteger
     ''' すでに値が存在する場合，設定する必要はありません
     ''' </param>
     ''' <param name="intPlace">コードの桁数</param>
-    Public Sub New(ByRef strText As String _
-                 , ByRef intCode As Integer _
-                 , ByRef bolTextWithCode As Boolean _
-                 , ByRef strSeparate As String _
-                 , ByRef intPlace As Integer)
+    Public Sub New(Optional ByRef strText As String = "" _
+                 , Optional ByRef intCode As Integer = 0 _
+                 , Optional ByRef bolTextWithCode As Boolean = False _
+                 , Optional ByRef strSeparate As String = DEFAULT_SEPARATE _
+                 , Optional ByRef intPlace As Integer = 0)
 
         ' Going through the setters applies the same Nothing and negative normalisation as later
         ' assignments.

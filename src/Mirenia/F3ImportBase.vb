@@ -89,7 +89,7 @@ Public Class F3ImportBase
                 'エラー情報が存在している場合は、エラーとしてメッセージを表示する
                 If .strエラー情報 <> "" Then
 
-                    Me.ShowErrorBox(User, MessageID.e_選択_指定, "ファイル", "指定", Nothing, Nothing, Nothing, Nothing, "↓(" & .strエラー情報 & ")")
+                    Me.ShowErrorBox(AppGlobal.User, MessageID.DATAINF項目処理名エラー, "ファイル", "指定", Nothing, Nothing, Nothing, Nothing, "↓(" & .strエラー情報 & ")")
 
                 End If
 
@@ -280,11 +280,11 @@ Public Class F3ImportBase
         Select Case strDbType
             Case "S"
                 mobjAdoDB = New CDB_SqlServer()
-                mobjAdoDB.MyConnection.ConnectionString = DB.GetConnectionStringSql(-1).ConnectionString
+                mobjAdoDB.MyConnection.ConnectionString = AppGlobal.DB.GetConnectionStringSql(-1).ConnectionString
 
             Case "J"
                 mobjAdoDB = New CDB_Jet()
-                mobjAdoDB.MyConnection.ConnectionString = DB.GetConnectionStringMdb(0, False).ConnectionString
+                mobjAdoDB.MyConnection.ConnectionString = AppGlobal.DB.GetConnectionStringMdb(0, False).ConnectionString
             Case Else
 
         End Select
@@ -343,7 +343,7 @@ Public Class F3ImportBase
         End If
 
         If str処理 <> "" Then
-            Me.ShowErrorBox(User, str処理)
+            Me.ShowErrorBox(AppGlobal.User, str処理)
             GoTo 終了処理
         End If
 
@@ -378,7 +378,7 @@ Public Class F3ImportBase
             If stResult.ex Is Nothing Then
                 Me.ShowInformationBox(Me, stResult.message)
             Else
-                Me.ShowErrorBox(User, stResult.message, stResult.ex, stResult.sql, Nothing)
+                Me.ShowErrorBox(AppGlobal.User, stResult.message, stResult.ex, stResult.sql, Nothing)
             End If
         Else
             Me.ShowInformationBox(Me, "データ取り込み完了")

@@ -298,7 +298,7 @@ Public Class FormBasis
         Try
             fs = IO.File.OpenWrite(filePath)
         Catch ex As Exception
-            ShowInformationBox(MessageID.OpenFileError)
+            ShowInformationBox(MessageID.PRINTINFファイル使用不可)
             Return False
         Finally
             If fs IsNot Nothing Then
@@ -341,7 +341,7 @@ Public Class FormBasis
                 If dataStr.Length > DgvColumnCount Then
 
                     ShowInformationBox(
-                        messageId:=MessageID.MessageID_E0302
+                        messageId:=MessageID.OTHERINFCSV読込列数超過
                         )
 
                     ' Rows already added before the wide line stay in the grid.
@@ -369,7 +369,7 @@ Public Class FormBasis
 
             ShowErrorBox(
                 usrAccount:=AppGlobal.User,
-                messageId:=MessageID.messageID_E0601,
+                messageId:=MessageID.DATAINF項目処理名中エラー,
                 replaceWord1:="CSVファイル",
                 replaceWord2:="取込",
                 expError:=ex
@@ -655,7 +655,7 @@ Public Class FormBasis
     ''' </summary>
     ''' <param name="objValue">日付項目(object)</param>
     ''' <returns>日付項目(DateTime値)</returns>
-    Protected Function GetDate(ByRef objValue As Object) As DateTime
+    Protected Shared Function GetDate(ByRef objValue As Object) As DateTime
         Return GetDate(objValue, Nothing)
 
     End Function
@@ -668,7 +668,7 @@ Public Class FormBasis
     ''' 　日付  : 成功時( datErrorValue の値に関わらず)<br/>
     ''' 　引数で渡されたエラー値: 失敗時<br/>
     ''' </returns>
-    Protected Function GetDate(ByRef objValue As Object, _
+    Protected Shared Function GetDate(ByRef objValue As Object, _
                                ByRef datErrorValue As DateTime) As DateTime
         '----------------------------------------------------------
         '   日付項目を取得
@@ -870,7 +870,7 @@ Public Class FormBasis
     ''' <param name="objValue">整数項目(object)</param>
     ''' <param name="intErrorValue">エラー値</param>
     ''' <returns>整数項目</returns>
-    Protected Overloads Function GetLong(ByRef objValue As Object, _
+    Protected Overloads Shared Function GetLong(ByRef objValue As Object, _
                                          ByRef intErrorValue As Long) As Long
         '----------------------------------------------------------
         '   整数項目を取得
@@ -902,7 +902,7 @@ Public Class FormBasis
     ''' </summary>
     ''' <param name="objValue">整数項目(object)</param>
     ''' <returns>整数項目(失敗時 Long.MinValue)</returns>
-    Protected Overloads Function GetLong(ByRef objValue As Object) As Long
+    Protected Overloads Shared Function GetLong(ByRef objValue As Object) As Long
 
         Return GetLong(objValue, Long.MinValue)
 
@@ -1172,7 +1172,7 @@ Public Class FormBasis
                     strWord = "'" + strWord + "'"
                 End If
 
-            Case DatabaseKind.MdbJetSingle, DatabaseKind.MdbJetDouble
+            Case DatabaseKind.MdbJet, DatabaseKind.MdbJetDouble
                 '-----------------------------------------------
                 '   MDB(JET4.0)用の文字列整形
                 '-----------------------------------------------
@@ -1267,7 +1267,7 @@ Public Class FormBasis
     ''' <param name="objValue">文字列項目</param>
     ''' <param name="strNullValue">null値</param>
     ''' <returns>文字列(null時 strNullValue の値)</returns>
-    Protected Overloads Function GetString(ByRef objValue As Object, _
+    Protected Overloads Shared Function GetString(ByRef objValue As Object, _
                                            ByRef strNullValue As String) As String
         Dim strValue As String              '文字列(戻り値)
 
@@ -1294,7 +1294,7 @@ Public Class FormBasis
     ''' </summary>
     ''' <param name="objValue">文字列項目</param>
     ''' <returns>文字列(null時 ""(なにも入っていない文字列))</returns>
-    Protected Overloads Function GetString(ByRef objValue As Object) As String
+    Protected Overloads Shared Function GetString(ByRef objValue As Object) As String
 
         Return GetString(objValue, String.Empty)
 
@@ -1864,7 +1864,7 @@ Public Class FormBasis
             ' state unchanged.
             Select Case intErrorIndex
                 Case 0
-                    If ShowQuestionBox(MessageID.questionID_Q0003,
+                    If ShowQuestionBox(MessageID.DATAQUSDB片肺処理確認,
                                        replaceValue1:="メイン",
                                        replaceValue2:="サブ",
                                        bolNoFocus:=True) Then
@@ -1873,7 +1873,7 @@ Public Class FormBasis
                     End If
 
                 Case 1
-                    If ShowQuestionBox(MessageID.questionID_Q0003,
+                    If ShowQuestionBox(MessageID.DATAQUSDB片肺処理確認,
                                        replaceValue1:="サブ",
                                        replaceValue2:="メイン",
                                        bolNoFocus:=True) Then
@@ -2079,7 +2079,7 @@ Public Class FormBasis
             AppGlobal.OpeLog.AddLogOnTran(pDbIx, Nothing, Nothing, pResult)
         Catch ex As Exception
             ShowErrorBox(AppGlobal.User,
-                         messageId:=MessageID.messageID_E0601,
+                         messageId:=MessageID.DATAINF項目処理名中エラー,
                          replaceWord1:="操作ログ",
                          replaceWord2:="登録",
                          expError:=ex, strSql:=AppGlobal.OpeLog.SqlError

@@ -563,7 +563,7 @@ Partial Public Class FormBasisContents
 
             If AppGlobal.Format.TryParseDate(strBirthday, wBirthday) = False Then
 
-                frmOwner.ShowInformationBox(MessageID.WorngData, "生年月日")
+                frmOwner.ShowInformationBox(MessageID.SEARCHINF日付不正, "生年月日")
                 txtBirthday.Select()
                 Return False
 
@@ -574,7 +574,7 @@ Partial Public Class FormBasisContents
         If txtSexName IsNot Nothing AndAlso txtSexName.Visible = True Then
             If txtSexName.IsInputValid(strSex) = False Then
 
-                frmOwner.ShowInformationBox(MessageID.RequireSexCode)
+                frmOwner.ShowInformationBox(MessageID.OTHERINF項目誤入力, "性別")
                 txtSexName.Select()
                 Return False
 
@@ -939,7 +939,7 @@ Partial Public Class FormBasisContents
         Select Case AppGlobal.System.SystemData
 
             Case SystemDataKind.一般
-                strSQL = strSQL & " IN('" & CType(SystemDataKind.一般, Integer) & "','" & CType(SystemDataKind.最終, Integer) & "')"
+                strSQL = strSQL & " IN('" & CType(SystemDataKind.一般, Integer) & "','" & CType(ElectionListKind.国民投票, Integer) & "')"
             Case SystemDataKind.農業委員会
                 strSQL = strSQL & "='" & CType(SystemDataKind.農業委員会, Integer) & "'"
             Case SystemDataKind.海区
@@ -1126,7 +1126,7 @@ LOOP_S01:
 
                     Mstバーコード名簿区分(1) = New CodeItemInteger
 
-                    Mstバーコード名簿区分(1).Code = CType(SystemDataKind.最終, Integer)
+                    Mstバーコード名簿区分(1).Code = CType(ElectionListKind.国民投票, Integer)
 
             End Select
 
@@ -1513,10 +1513,10 @@ LOOP_S02:
                 If isGG OrElse inputLen <= 4 Then
                     Select Case AppGlobal.DB.Kind
 
-                        Case DatabaseKind.MsSQL
+                        Case DatabaseKind.SqlServer
                             Return "RIGHT(CONVERT(VARCHAR," & strField & ",112)," & inputLen.ToString & ")='" & substLen & "'"
 
-                        Case DatabaseKind.Postgres, DatabaseKind.OleDb
+                        Case DatabaseKind.MdbJet, DatabaseKind.MdbJetDouble
 
                             Return "Right(Format(" & strField & ",'yyyyMMdd')," & inputLen.ToString & ")='" & substLen & "'"
 
@@ -1528,7 +1528,7 @@ LOOP_S02:
                 Else
                     Select Case AppGlobal.DB.Kind
 
-                        Case DatabaseKind.MsSQL
+                        Case DatabaseKind.SqlServer
                             Dim strFormat As String = "(CASE"
 
                             For ix = AppGlobal.Format.FormatDataJPI.Count - 1 To 0 Step -1
@@ -1543,7 +1543,7 @@ LOOP_S02:
                             strFormat &= " END)"
                             Return "RIGHT(" & strFormat & "," & inputLen.ToString & ")='" & substLen & "'"
 
-                        Case DatabaseKind.Postgres, DatabaseKind.OleDb
+                        Case DatabaseKind.MdbJet, DatabaseKind.MdbJetDouble
 
                             Return "Right(Format(" & strField & ",'eeMMdd')," & inputLen.ToString & ")='" & substLen & "'"
 
@@ -2203,7 +2203,7 @@ LOOP_S02:
 
         Catch ex As Exception
 
-            ShowErrorBox(AppGlobal.User, MessageID.ErrorCommonSysyem, "バーコード", Nothing, ex)
+            ShowErrorBox(AppGlobal.User, MessageID.DATAINF項目処理中エラー, "バーコード", Nothing, ex)
 
             strBarcode = String.Empty
 
@@ -2259,7 +2259,7 @@ LOOP_S02:
     Protected Sub ShowPersonLockByOther(ByVal rowLock As DataRow)
         If rowLock Is Nothing Then
         Else
-            ShowInformationBox(MessageID.LockPersonAppliMaker, New FieldInfoString(rowLock, "e_kojin"), New FieldInfoString(rowLock, "e_mcn"))
+            ShowInformationBox(MessageID.SEARCHINF他端末排他, rowLock("e_kojin").ToString, rowLock("e_mcn").ToString)
         End If
     End Sub
 

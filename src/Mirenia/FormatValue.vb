@@ -1037,7 +1037,7 @@ Public Class FormatValue
         Dim BATCH_MAX As Integer = 56  '半角カナ ｦ～ﾝ の文字数
         Dim uses As New List(Of String())
         Select Case db.Kind
-            Case DatabaseKind.MSSQLSERVER
+            Case DatabaseKind.SqlServer
                 ' Japanese_CI_AI is neither kana- nor width-sensitive, so the LIKE filter also
                 ' matches the hiragana and full-width forms.
                 cn = " COLLATE Japanese_CI_AI"
@@ -1079,7 +1079,7 @@ Public Class FormatValue
         Dim tar As New List(Of String)
 
         Select Case db.Kind
-            Case DatabaseKind.MSSQLSERVER
+            Case DatabaseKind.SqlServer
                 ' Japanese_BIN2 compares code points, so each rule's LIKE matches only its exact
                 ' half-width text and not the small, large or wide variants.
                 cn = " COLLATE Japanese_BIN2"

@@ -513,7 +513,7 @@ Public Class Login : Inherits FormBasis
     Private Function setOutPutPath(ByRef dbKind As DatabaseKind) As Boolean
         Dim ret As Boolean = True
         Select Case dbKind
-            Case DatabaseKind.Undefined
+            Case DatabaseKind.None
                 AppGlobal.System.ErrorLogDirPath = My.Application.Info.DirectoryPath & "\log"
             Case DatabaseKind.MdbJet, DatabaseKind.MdbJetDouble
                 Dim dbck As System.Data.OleDb.OleDbConnectionStringBuilder = AppGlobal.DB.GetConnectionStringMdb(0, False)
@@ -637,7 +637,7 @@ Public Class Login : Inherits FormBasis
         ' An ID that is empty after Trim is rejected before any database call and is not counted
         ' as a failed attempt.
         If id.Length < 1 Then
-            ShowErrorBox(Nothing, MessageID.E4200, "ログインＩＤ", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            ShowErrorBox(Nothing, MessageID.OTHERINF項目未入力, "ログインＩＤ", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             TxtLoginID.Focus()
             Return
         End If
@@ -691,7 +691,7 @@ Public Class Login : Inherits FormBasis
                 TxtPassword.Enabled = True
                 TxtLoginID.Focus()
             Else
-                ShowErrorBox(Nothing, MessageID.E4400, getSystemName(), Nothing, exResult, Nothing, Nothing, exResult.Message & "↓", Nothing)
+                ShowErrorBox(Nothing, MessageID.OTHERINFシステム終了, getSystemName(), Nothing, exResult, Nothing, Nothing, exResult.Message & "↓", Nothing)
                 Me.Hide()
                 Me.Close()
             End If

@@ -1,7 +1,6 @@
 Option Strict On
 Option Explicit On
 
-Imports TabConstants
 
 Namespace Mirenia
 Partial Public Class MessageSetting

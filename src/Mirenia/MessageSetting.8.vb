@@ -3,7 +3,6 @@ Option Explicit On
 Option Infer Off
 
 Imports System.Data
-Imports Mirenia.DbConnector
 
 Namespace Mirenia
 Partial Public Class MessageSetting
@@ -527,7 +526,7 @@ Partial Public Class MessageSetting
         Dim dlgMessage As MessageDialog = Nothing
         Dim notBox As Object = Nothing
         Select Case objMessage.ShowKind
-            Case MessageShowKind.BOX_OK, MessageShowKind.BOX_YESNO, MessageShowKind.BOX_YESNO_N
+            Case MessageShowKind.BOX_OK, MessageShowKind.BOX_YESNO_Y, MessageShowKind.BOX_YESNO_N
 
                 dlgMessage = New MessageDialog
                 dlgMessage.MessageClear = True

@@ -71,9 +71,8 @@ Partial Public Class MessageSetting
                     If rows.Any Then
                         Dim r As DataRow = rows.First
                         ' A stored row with a blank message is overwritten with the default, which
-                        ' marks it modified so the save below writes it back; NONE keeps its
-                        ' stored value.
-                        If id <> MessageID.NONE AndAlso (r.IsNull("メッセージ") OrElse String.IsNullOrEmpty(r.Field(Of String)("メッセージ"))) Then
+                        ' marks it modified so the save below writes it back.
+                        If r.IsNull("メッセージ") OrElse String.IsNullOrEmpty(r.Field(Of String)("メッセージ")) Then
                             message.FillToDataRow(r, AppGlobal.User.UserID)
                         Else
                             message.GetValue(rows)

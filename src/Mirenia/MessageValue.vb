@@ -817,8 +817,8 @@ Public Class MessageValue
             ' ExceptionDbSelect.
             tmpRow = datTable.FirstOrDefault(Function(r) r.Field(Of Short)("ID") = mID AndAlso r.Field(Of Byte)("画面種別") = mKind)
             ' 当該画面種別の設定が無い場合は共通の設定を使う。
-            If tmpRow Is Nothing And mKind <> MessageTypeCustomKind.Common Then
-                tmpRow = datTable.FirstOrDefault(Function(r) r.Field(Of Short)("ID") = mID AndAlso r.Field(Of Byte)("画面種別") = MessageTypeCustomKind.Common)
+            If tmpRow Is Nothing And mKind <> MessageTypeCustomKind.GENERAL Then
+                tmpRow = datTable.FirstOrDefault(Function(r) r.Field(Of Short)("ID") = mID AndAlso r.Field(Of Byte)("画面種別") = MessageTypeCustomKind.GENERAL)
             End If
             If tmpRow IsNot Nothing Then
                 GetValue(tmpRow)
@@ -905,7 +905,7 @@ Public Class MessageValue
                 .CommandText = sql
                 AddUpdateParams(objCommand)
                 SetUpdateParams(objCommand, DatabaseKind.None, AppGlobal.User.UserID)
-                Dim cnt As Integer = AppGlobal.DB.ExecuteCommandSql(objCommand, "", -1, Nothing)
+                Dim cnt As Integer = AppGlobal.DB.ExecuteCommandSql(objCommand, "")
                 ' No row was updated, so the key is not in the table yet and the same values are
                 ' inserted instead.
                 If cnt = 0 Then 'マスタに登録されていなかった場合も考慮する。
@@ -919,7 +919,7 @@ Public Class MessageValue
                         If .Transaction IsNot Nothing Then
                             cmdIns.Transaction = .Transaction
                         End If
-                        cnt = AppGlobal.DB.ExecuteCommandSql(cmdIns, "", -1, Nothing)
+                        cnt = AppGlobal.DB.ExecuteCommandSql(cmdIns, "")
                     End Using
                 End If
                 ' Exactly one row must be affected by the update or the insert. Zero rows, or more

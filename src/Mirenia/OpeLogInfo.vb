@@ -344,8 +344,8 @@ Public Class OpeLogInfo
                                         ItemValue.Key _
                                       , ItemValue.Value _
                                       , If(ItemValue.Key = "件数" _
-                                         , OperationLog.eSeparationKind.Other _
-                                         , OperationLog.eSeparationKind.Default _
+                                         , OperationLog.eSeparationKind.Number _
+                                         , OperationLog.eSeparationKind.Normal _
                                           ) _
                                     )).ToArray)
         End If

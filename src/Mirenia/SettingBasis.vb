@@ -204,7 +204,7 @@ Public Class SettingBasis
 	''' <param name="strDelete">レコードを削除する場合に実行するSQL</param>
 	Protected Function ExecuteSql(ByRef dbCommand As DbCommand(), ByRef intRetryCount As Integer _
 								, ByRef strUpdate As String, ByRef strInsert As String _
-								, ByRef strDelete As String) As Boolean
+								, Optional ByRef strDelete As String = Nothing) As Boolean
 		Dim blnContinue As Boolean = True
 		Dim exErrUpdate As ExceptionDbUpdate = Nothing
 		Dim strCommand As String = String.Empty
@@ -220,14 +220,14 @@ Public Class SettingBasis
 			' The same statement runs on every command of the array, each under its own
 			' transaction.
 			For intPos As Integer = 0 To dbCommand.Length - 1
-				Dim intResult As Integer = AppGlobal.DB.ExecuteCommandSql(dbCommand(intPos), strCommand, -1, Nothing)
+				Dim intResult As Integer = AppGlobal.DB.ExecuteCommandSql(dbCommand(intPos), strCommand)
 				' An UPDATE that touched no rows falls back to the INSERT only when one was given.
 				' After the fallback strCommand stays the INSERT, so later commands in the array
 				' run the INSERT directly.
 				If intResult = 0 And strCommand.Equals(strUpdate) And Not String.IsNullOrEmpty(strInsert) Then
 					'db.ExacuteSqlでのエラーではなく、0ならレコードがないと判断し、新規登録
 					strCommand = strInsert
-					intResult = AppGlobal.DB.ExecuteCommandSql(dbCommand(intPos), strCommand, -1, Nothing)
+					intResult = AppGlobal.DB.ExecuteCommandSql(dbCommand(intPos), strCommand)
 				End If
 				Dim isErrForUpdate As Boolean = False
 				' An UPDATE or INSERT must affect exactly one row. When only one of the two

@@ -1,4 +1,3 @@
-Imports DataManager
 
 Namespace Mirenia
 Public Class UserAccount

@@ -66,7 +66,7 @@ Public Class clsError
         errmsg = "未定義エラー"
         discription = ""
         If m_ErrCsv.Count > 0 Then
-            For Each data In m_ErrCsv
+            For Each data As ErrCsv In m_ErrCsv
                 ' If a code appears twice, the first row in the file wins.
                 If data.code = errcode Then
                     errmsg = data.msg

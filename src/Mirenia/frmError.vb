@@ -40,8 +40,8 @@ Public Class frmError
             Hide()
 
             Dim m As String = "一時的に交付機連携機能を無効にしますか？↓改めて交付機連携機能を有効にする場合は↓システムの再起動をしてください"
-            If Me.ShowQuestionBox(Me, m, True, MessageIconKind.q, True) Then
-                Dim inRet As Integer = Integer.MinValue
+            If Me.ShowQuestionBox(Me, m, True, MessageIconKind.SYS_QUESTION, True) Then
+                Dim inRet As Integer = New clsBa7nIf().IfClose()
 
                 ' The flag is cleared before RefreshSetting so the refresh runs with the link
                 ' already off.

@@ -7,7 +7,6 @@ using System.Data;
 using DocumentFormat.OpenXml.Packaging;
 using DocumentFormat.OpenXml.Spreadsheet;
 using DocumentFormat.OpenXml;
-using Common.Log;
 
 using System.Drawing;
 using NPOI.XSSF.Streaming;
@@ -1003,9 +1002,10 @@ namespace DataImport.CardBLL
         public void Dispose()
         {
             // Forces a full collection before asking Windows to trim the working set, so freed
-            // memory can be returned to the system.
+            // memory can be returned to the system. The Windows call does not exist under Mono.
             GC.Collect();
-            SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1);
+            if (Type.GetType("Mono.Runtime") == null)
+                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1);
         }
     }
 }
