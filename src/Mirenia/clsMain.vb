@@ -2,7 +2,8 @@ Namespace Mirenia
 Public Class clsMain
 
     ''' <summary>
-    ''' Initialises and then shuts down straight away. AppEnd runs whether or not AppInit succeeded.
+    ''' Initialises, runs the Login screen until it closes, then ends. Login and AppEnd run only
+    ''' when AppInit succeeded, since only then does this instance hold g_AppMutex.
     ''' </summary>
     Public Shared Sub Main()
 
@@ -11,7 +12,10 @@ Public Class clsMain
         Dim ret As Boolean
 
         ret = AppInit()
-        ret = AppEnd()
+        If ret Then
+            Application.Run(New Login())
+            ret = AppEnd()
+        End If
 
     End Sub
 
@@ -37,6 +41,14 @@ Public Class clsMain
             ' returned.
             If Not ret Then
                 clsGlobal.ErrDlg(clsOpeLog.LOGTYP.ERR, "エラー定義ファイルが読み込めません。")
+            End If
+        End If
+
+        '多重起動チェック（取得できたときだけAppEndが開放する）
+        If ret Then
+            ret = clsGlobal.g_AppMutex.WaitOne(0, False)
+            If Not ret Then
+                clsOpeLog.PutLog(clsOpeLog.LOGTYP.WAN, "多重起動のため終了します。")
             End If
         End If
 

@@ -30,6 +30,7 @@ namespace DataImport.Card
             {
                 Name = "dgv_report", Location = new Point(20, 100), Size = new Size(980, 560),
                 ReadOnly = true, AllowUserToAddRows = false, BackgroundColor = Color.White,
+                AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells,
             };
             Controls.Add(dgv_report);
             dgv_report.DataBindingComplete += (s, e) =>

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Windows.Forms;
 using DataImport.CardBLL;
 using DataImport.UIControl;
+using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
 namespace DataImport.Card
@@ -94,7 +95,8 @@ namespace DataImport.Card
             foreach (DataColumn c in r.Table.Columns) o[c.ColumnName] = Convert.ToString(r[c]);
             if (kind == "CardInfo")
             {
-                o = JObject.FromObject(o.ToObject<DataImport.CardModel.CardInfo>());
+                o = JObject.FromObject(o.ToObject<DataImport.CardModel.CardInfo>(),
+                    JsonSerializer.Create(new JsonSerializerSettings { NullValueHandling = NullValueHandling.Ignore }));
             }
             return o;
         }
