@@ -3,12 +3,14 @@
  * Neither the device nor the library exists on these machines; this library takes their place
  * for clsBa7nIf (src/Mirenia/clsBa7nIf.vb), with the exports and frame layouts its Declare
  * statements and Pack:=1 structures imply. The machine's state is kept in memory and every
- * request is answered from it.
+ * request is answered from it. The callers give no meaning to T_STATUS Status1/Status2, so the
+ * stand-in reports there the last mode (ModeSetting, C8) and the last action (Action, C5).
+ * A command it does not know, or a frame of the wrong length, is answered with result 0x01.
  *
  * BA7N_STUB_OPEN_FAIL=<code>  (decimal or 0x hex) makes BA7N_Open fail with that code.
  * BA7N_STUB_DEVICE_ERROR=<code> is reported as the device error code (T_STATUS.m_ErrCode).
  *
- * Build: gcc -shared -fPIC -o libDLL_Ba7nUsb.so ba7nusb.c
+ * Build: sh build.sh  (gcc -shared -fPIC -o libDLL_Ba7nUsb.so ba7nusb.c)
  */
 #include <stdint.h>
 #include <stdio.h>

@@ -134,22 +134,25 @@ Public Class Engine
                     If rd.FieldCount > 0 Then
                         r.HasRows = True
                         r.CurCmd = &HC1
+                        Dim origin = Origins(rd)
                         For i = 0 To rd.FieldCount - 1
                             r.Names.Add(rd.GetName(i))
-                            r.DeclTypes.Add(Nothing)
+                            r.DeclTypes.Add(origin(i))
                         Next
                         Dim first = True
                         While Not FmtOnly AndAlso rd.Read()
                             Dim row(rd.FieldCount - 1) As Object
                             For i = 0 To rd.FieldCount - 1
                                 row(i) = rd.GetValue(i)
-                                If first Then r.DeclTypes(i) = SafeType(rd, i)
+                                If first AndAlso origin(i) Is Nothing Then r.DeclTypes(i) = SafeType(rd, i)
                             Next
                             first = False
                             r.Rows.Add(row)
                         End While
                         If first Then
-                            For i = 0 To rd.FieldCount - 1 : r.DeclTypes(i) = SafeType(rd, i) : Next
+                            For i = 0 To rd.FieldCount - 1
+                                If origin(i) Is Nothing Then r.DeclTypes(i) = SafeType(rd, i)
+                            Next
                         End If
                         r.Count = r.Rows.Count
                     End If
@@ -164,6 +167,35 @@ Public Class Engine
             End Try
         End Using
         Return r
+    End Function
+
+    ' The declared T-SQL type (with its length) of each result column that comes from a table column
+    Private Function Origins(rd As SqliteDataReader) As String()
+        Dim res(rd.FieldCount - 1) As String
+        Try
+            Dim st = rd.GetSchemaTable()
+            Dim cache As New Dictionary(Of String, Dictionary(Of String, String))(StringComparer.OrdinalIgnoreCase)
+            For i = 0 To rd.FieldCount - 1
+                Dim bt = TryCast(st.Rows(i)("BaseTableName"), String)
+                Dim bc = TryCast(st.Rows(i)("BaseColumnName"), String)
+                If String.IsNullOrEmpty(bt) OrElse String.IsNullOrEmpty(bc) Then Continue For
+                If Not cache.ContainsKey(bt) Then
+                    Dim m As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                    Using c = Db.CreateCommand()
+                        c.CommandText = "SELECT name, type FROM pragma_table_info(@t)"
+                        c.Parameters.AddWithValue("@t", bt)
+                        Using r2 = c.ExecuteReader()
+                            While r2.Read() : m(r2.GetString(0)) = r2.GetString(1) : End While
+                        End Using
+                    End Using
+                    cache(bt) = m
+                End If
+                Dim ty As String = Nothing
+                If cache(bt).TryGetValue(bc, ty) AndAlso ty <> "" Then res(i) = ty
+            Next
+        Catch
+        End Try
+        Return res
     End Function
 
     Private Shared Function SafeType(rd As SqliteDataReader, i As Integer) As String
@@ -313,17 +345,17 @@ Public Class Engine
                 t.RemoveRange(i - 1, 2) : fromIx -= 2
             End If
         Next
-        ' first FROM item: name [AS] alias
+        ' first FROM item: name [AS] aliasName
         Dim p = fromIx + 1
         Dim tbl = t(p).Text
-        Dim alias = tbl
+        Dim aliasName = tbl
         Dim itemEnd = p
         If p + 2 < t.Count AndAlso t(p + 1).IsW("AS") Then
-            alias = t(p + 2).Text : itemEnd = p + 2
+            aliasName = t(p + 2).Text : itemEnd = p + 2
         ElseIf p + 1 < t.Count AndAlso (t(p + 1).Kind = TK.Ident OrElse (t(p + 1).Kind = TK.Word AndAlso Not t(p + 1).IsW("INNER", "LEFT", "JOIN", "WHERE", "CROSS", "RIGHT", "FULL"))) Then
-            alias = t(p + 1).Text : itemEnd = p + 1
+            aliasName = t(p + 1).Text : itemEnd = p + 1
         End If
-        If Not String.Equals(alias, target, StringComparison.OrdinalIgnoreCase) AndAlso Not String.Equals(tbl, target, StringComparison.OrdinalIgnoreCase) Then Return
+        If Not String.Equals(aliasName, target, StringComparison.OrdinalIgnoreCase) AndAlso Not String.Equals(tbl, target, StringComparison.OrdinalIgnoreCase) Then Return
         ' the JOIN that follows
         Dim j = itemEnd + 1
         If j < t.Count AndAlso t(j).IsW("INNER") Then j += 1
@@ -358,10 +390,10 @@ Public Class Engine
             End If
             t.RemoveRange(fromIx + 1, j - fromIx)
         End If
-        ' UPDATE T AS alias
+        ' UPDATE T AS aliasName
         t(u + 1) = New Tok(TK.Ident, tbl, True)
-        If Not String.Equals(alias, tbl, StringComparison.OrdinalIgnoreCase) Then
-            t.InsertRange(u + 2, {New Tok(TK.Word, "AS"), New Tok(TK.Ident, alias)})
+        If Not String.Equals(aliasName, tbl, StringComparison.OrdinalIgnoreCase) Then
+            t.InsertRange(u + 2, {New Tok(TK.Word, "AS"), New Tok(TK.Ident, aliasName)})
         End If
     End Sub
 

@@ -162,14 +162,15 @@ Public Module TSql
         Dim res As New List(Of List(Of Tok))
         Dim cur As New List(Of Tok)
         Dim depth = 0
-        For Each t In all
+        For ti = 0 To all.Count - 1
+            Dim t = all(ti)
             If t.IsOp("(") Then depth += 1
             If t.IsOp(")") Then depth -= 1
             If depth = 0 AndAlso t.IsOp(";") Then
                 If cur.Count > 0 Then res.Add(cur)
                 cur = New List(Of Tok) : Continue For
             End If
-            If depth = 0 AndAlso cur.Count > 0 AndAlso t.Kind = TK.Word AndAlso StartsNew(cur, t) Then
+            If depth = 0 AndAlso cur.Count > 0 AndAlso t.Kind = TK.Word AndAlso StartsNew(cur, t, If(ti + 1 < all.Count, all(ti + 1), Nothing)) Then
                 res.Add(cur) : cur = New List(Of Tok)
             End If
             cur.Add(t)
@@ -178,14 +179,17 @@ Public Module TSql
         Return res
     End Function
 
-    Private Function StartsNew(cur As List(Of Tok), t As Tok) As Boolean
+    Private Function StartsNew(cur As List(Of Tok), t As Tok, nxt As Tok) As Boolean
         Dim first = cur(0)
         Dim prev = cur(cur.Count - 1)
+        If prev.IsW("BULK") Then Return False
         If first.IsW("CREATE") AndAlso cur.Count > 1 AndAlso (cur(1).IsW("VIEW", "PROCEDURE", "PROC", "FUNCTION", "TRIGGER")) Then
             ' a view body runs to the next statement keyword that cannot be part of a SELECT
             Return t.IsW(AlwaysStart) OrElse t.IsW("INSERT", "UPDATE", "DELETE", "SET")
         End If
-        If t.IsW(AlwaysStart) Then Return Not (first.IsW("ALTER") AndAlso (t.IsW("DROP") OrElse prev.IsW("ADD")))
+        If t.IsW("ALTER", "DROP", "CREATE") AndAlso (nxt Is Nothing OrElse Not nxt.IsW("TABLE", "VIEW", "INDEX", "PROCEDURE", "PROC", "FUNCTION", "TRIGGER", "UNIQUE", "NONCLUSTERED", "CLUSTERED", "DATABASE", "SCHEMA")) Then Return False
+        If first.IsW("ALTER") Then Return t.IsW("ALTER", "CREATE", "DROP", "TRUNCATE", "BULK", "EXEC", "EXECUTE", "DECLARE", "INSERT", "UPDATE", "DELETE", "SELECT", "SET")
+        If t.IsW(AlwaysStart) Then Return True
         If first.IsW("SET") Then Return t.IsW("SET", "SELECT", "INSERT", "UPDATE", "DELETE", "WITH", "IF", "BEGIN", "COMMIT", "ROLLBACK")
         If t.IsW("INSERT") Then Return Not (first.IsW("WITH") AndAlso prev.IsOp(")"))
         If t.IsW("UPDATE", "DELETE") Then Return Not prev.IsW("ON") AndAlso Not (first.IsW("WITH") AndAlso prev.IsOp(")"))

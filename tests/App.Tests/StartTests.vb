@@ -4,6 +4,10 @@ Imports System.Windows.Forms
 ''' <summary>The start job: clsMain.AppInit / AppEnd, the operation log and ErrorDef.csv.</summary>
 Public Class StartTests
 
+    Public Sub New()
+        ProgramFolder.Prepare()
+    End Sub
+
     Private Shared Function LogLines() As String()
         Dim path As String = IO.Path.Combine(Application.StartupPath, "OPELOG", "LOG" & Date.Now.ToString("yyyyMMdd") & ".csv")
         Return File.ReadAllLines(path, Encoding.GetEncoding("Shift_JIS"))
