@@ -112,11 +112,28 @@ Public Class Engine
         ElseIf f.IsW("CREATE") AndAlso t.Count > 2 AndAlso t(1).IsW("TABLE") Then
             TSql.Rewrite(t)
             CreateTable(t)
+            Using c = Db.CreateCommand()
+                c.CommandText = TSql.Emit(t)
+                Try
+                    c.ExecuteNonQuery()
+                Catch ex As SqliteException
+                    Throw New SqlError(ex.Message & " [" & c.CommandText & "]")
+                End Try
+            End Using
+            DateTriggers(t(2).Text)
+            Return r
         ElseIf f.IsW("CREATE") AndAlso t.Count > 2 AndAlso t(1).IsW("INDEX", "UNIQUE", "NONCLUSTERED", "CLUSTERED") Then
             TSql.Rewrite(t)
         Else
             TSql.Rewrite(t)
             UpdateFrom(t)
+            If f.IsW("CREATE") AndAlso t.Count > 3 AndAlso t(1).IsW("VIEW") Then
+                ' CREATE VIEW v AS (SELECT ...): SQLite takes no parentheses around the body
+                Dim a = t.FindIndex(Function(x) x.IsW("AS"))
+                If a > 0 AndAlso a + 1 < t.Count AndAlso t(a + 1).IsOp("(") AndAlso CloseOf(t, a + 1) = t.Count - 1 Then
+                    t.RemoveAt(t.Count - 1) : t.RemoveAt(a + 1)
+                End If
+            End If
         End If
 
         Dim verb = MainVerb(t)
@@ -264,6 +281,27 @@ Public Class Engine
         End If
         t.RemoveRange(tyStart, ty - tyStart + 1)
         t.Insert(tyStart, New Tok(TK.Word, "INTEGER"))
+    End Sub
+
+    ' Values put into datetime columns are stored as 'yyyy-MM-dd HH:mm:ss.fff', as SQL Server converts them.
+    Private Sub DateTriggers(tbl As String)
+        Dim cols As New List(Of String)
+        Using c = Db.CreateCommand()
+            c.CommandText = "SELECT name, type FROM pragma_table_info(@t)"
+            c.Parameters.AddWithValue("@t", tbl)
+            Using rd = c.ExecuteReader()
+                While rd.Read()
+                    If TypeInfo.Parse(rd.GetString(1)).Kind = TypeKind.DateTime Then cols.Add(rd.GetString(0))
+                End While
+            End Using
+        End Using
+        Dim k = 0
+        For Each col In cols
+            k += 1
+            Dim body = " BEGIN UPDATE " & Q(tbl) & " SET " & Q(col) & " = TSQL_CONVERT('datetime', " & Q(col) & ") WHERE rowid = NEW.rowid AND " & Q(col) & " IS NOT NULL AND " & Q(col) & " NOT GLOB '[0-9][0-9][0-9][0-9]-[0-9][0-9]-[0-9][0-9] [0-9][0-9]:[0-9][0-9]:[0-9][0-9].[0-9][0-9][0-9]'; END"
+            Exec("CREATE TRIGGER " & Q("tsql_dt_i_" & tbl & "_" & k.ToString) & " AFTER INSERT ON " & Q(tbl) & body)
+            Exec("CREATE TRIGGER " & Q("tsql_dt_u_" & tbl & "_" & k.ToString) & " AFTER UPDATE OF " & Q(col) & " ON " & Q(tbl) & body)
+        Next
     End Sub
 
     ' ALTER TABLE t ALTER COLUMN c type [NULL|NOT NULL]: the declared type is replaced in the schema text.

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Runtime.CompilerServices;
@@ -36,16 +37,16 @@ namespace DataImport.Tests
         }
 
         // Runs oper_type zh|kind through OpenIni; returns the txt's rows as header → value maps (null: no file).
-        static System.Collections.Generic.List<System.Collections.Generic.Dictionary<string, string>> Run(string kind, string file)
+        static List<Dictionary<string, string>> Run(string kind, string file)
         {
-            string ini = Application.StartupPath + @"\DataImport.ini";
-            File.WriteAllText(ini, "[Card]\nprodeuct=oper\noper_type=zh|" + kind + "\nold_path=" + Path.GetTempPath() + "zh" + Guid.NewGuid().ToString("N")
-                + "\nzh_conn=" + Server + ";Database=zh_test\n");
+            string ini = Application.StartupPath + @"\DataImport.ini", pos = Path.Combine(Path.GetTempPath(), "zh" + Guid.NewGuid().ToString("N"));
+            File.WriteAllText(ini, "[Card]\nprodeuct=oper\noper_type=zh|" + kind + "\nold_path=" + pos + "\nzh_conn=" + Server + ";Database=zh_test\n");
             new ImportFun().OpenIni();
             Assert.DoesNotContain("ret=", File.ReadAllText(ini));
             string txt = DataImportParm.TxtPath + @"\" + file;
-            if (!File.Exists(txt)) return null;
-            string[] lines = File.ReadAllLines(txt, Encoding.Default);
+            string[] lines = File.Exists(txt) ? File.ReadAllLines(txt, Encoding.Default) : null;
+            Directory.Delete(pos, true);
+            if (lines == null) return null;
             string[] head = lines[0].Split('\t');
             return lines.Skip(1).Select(l => head.Zip(l.Split('\t'), (h, v) => new { h, v }).ToDictionary(p => p.h, p => p.v)).ToList();
         }
