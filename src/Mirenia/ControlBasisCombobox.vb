@@ -35,7 +35,7 @@ Public Class ControlBasisCombobox
         mBackNormal = Color.White
         mForeNormal = Color.Black
         mBackFocus = mBackNormal
-        mForeNormal = mForeNormal
+        mForeFocus = mForeNormal
         MyBase.BackColor = mBackNormal
         MyBase.ForeColor = mForeNormal
 

@@ -30,7 +30,7 @@ Public Class ControlBasisListbox
         ' Selection colours are used only by OnDrawItem.
         mForeNormal = Color.Black
         mBackFocus = mBackNormal
-        mForeNormal = mForeNormal
+        mForeFocus = mForeNormal
 
         ' Yellow and black are the selection defaults, independent of the focus and normal
         ' colours.

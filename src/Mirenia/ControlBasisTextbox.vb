@@ -73,7 +73,7 @@ Namespace Mirenia
             ' The focus back colour starts equal to the normal one, so focusing shows no change
             ' until BackFocusColor is set.
             mBackFocus = mBackNormal
-            mForeNormal = mForeNormal
+            mForeFocus = mForeNormal
             '初期化コードをここに追加します。
             MyBase.BackColor = mBackNormal
             MyBase.ForeColor = mForeNormal
@@ -616,7 +616,7 @@ Namespace Mirenia
             Me.SelectionStart = 0
             Me.SelectionLength = 0
             Me.SelectionStart = intSelectionStart
-            Me.SelectionLength = Me.SelectionLength
+            Me.SelectionLength = intSelectionLength
         End Sub
 
         ''' <summary>コントロールのフォーカス有無から枠取りの色を制御する</summary>

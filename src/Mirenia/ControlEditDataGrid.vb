@@ -192,7 +192,7 @@ Public Class ControlEditDataGrid
         MyBase.OnRowsRemoved(e)
 
         'ヘッダ文字列の設定
-        setRowHeaderValue(e.RowIndex + e.RowCount - 1)
+        setRowHeaderValue(e.RowIndex)
 
         '編集された通知
         setEditing()

@@ -1946,7 +1946,11 @@ LOOP_S02:
 
                             Case LabelItem.人数カウンタ
 
-                                strText = CType(FormBasis.GetString(drvInfo(0).Item("カウンタ")), String).Trim
+                                If drvInfo.Length > 0 Then
+
+                                    strText = CType(FormBasis.GetString(drvInfo(0).Item("カウンタ")), String).Trim
+
+                                End If
 
                             Case LabelItem.請求方法
 

@@ -58,7 +58,7 @@ Public Class RemoteApp
         ' SessionIDを、半角スペース区切りの配列にする
         _ary_SessionID = _SessionID.Split(Char.Parse(" "))
 
-        If _ary_SessionID.Count < EnumSessionId.username + 1 Then Return _value
+        If _ary_SessionID.Count < EnumSessionId.id + 1 Then Return _value
 
         ' 呼出し元のリモート端末名を取得
         Try
