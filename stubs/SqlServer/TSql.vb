@@ -135,9 +135,11 @@ Public Module TSql
 
     Public Function Emit(toks As List(Of Tok)) As String
         Dim sb As New StringBuilder
+        Dim prev As Tok = Nothing
         For Each t In toks
-            If sb.Length > 0 AndAlso t.Sp Then sb.Append(" "c)
+            If sb.Length > 0 AndAlso (t.Sp OrElse (prev.Kind <> TK.Op AndAlso t.Kind <> TK.Op)) Then sb.Append(" "c)
             sb.Append(t.Emit())
+            prev = t
         Next
         Return sb.ToString
     End Function
