@@ -249,10 +249,35 @@ Public Class Engine
     ' CREATE TABLE: IDENTITY column -> INTEGER PRIMARY KEY AUTOINCREMENT, other PRIMARY KEY -> UNIQUE,
     ' (max) lengths -> (-1) so SQLite takes the declared type.
     Private Sub CreateTable(t As List(Of Tok))
-        Dim idIx = t.FindIndex(Function(x) x.IsW("IDENTITY"))
         For i = t.Count - 2 To 1 Step -1
             If t(i).IsOp("(") AndAlso t(i + 1).IsW("MAX") Then t(i + 1) = New Tok(TK.Num, "-1", False)
         Next
+        ' text columns compare case-insensitively, as under a _CI_ collation
+        Dim open = t.FindIndex(Function(x) x.IsOp("("))
+        Dim p = open + 1
+        While open > 0 AndAlso p < t.Count - 1
+            If (t(p).Kind = TK.Ident OrElse t(p).Kind = TK.Word) AndAlso Not t(p).IsW("CONSTRAINT", "PRIMARY", "UNIQUE", "CHECK", "FOREIGN", "INDEX") AndAlso p + 1 < t.Count AndAlso (t(p + 1).Kind = TK.Word OrElse t(p + 1).Kind = TK.Ident) Then
+                Dim tyEnd = p + 1
+                If tyEnd + 1 < t.Count AndAlso t(tyEnd + 1).IsOp("(") Then tyEnd = CloseOf(t, tyEnd + 1)
+                Dim k = TypeInfo.Parse(t(p + 1).Text).Kind
+                If k = TypeKind.VarChar OrElse k = TypeKind.NVarChar Then
+                    t.InsertRange(tyEnd + 1, {New Tok(TK.Word, "COLLATE"), New Tok(TK.Word, "NOCASE")})
+                End If
+            End If
+            ' next definition
+            Dim d = 0
+            While p < t.Count
+                If t(p).IsOp("(") Then d += 1
+                If t(p).IsOp(")") Then
+                    If d = 0 Then Exit While
+                    d -= 1
+                End If
+                If d = 0 AndAlso t(p).IsOp(",") Then Exit While
+                p += 1
+            End While
+            p += 1
+        End While
+        Dim idIx = t.FindIndex(Function(x) x.IsW("IDENTITY"))
         If idIx < 0 Then Return
         ' the type before IDENTITY becomes INTEGER
         Dim ty = idIx - 1
