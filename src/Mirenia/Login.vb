@@ -355,6 +355,8 @@ Public Class Login : Inherits FormBasis
     End Sub
 
     Private Sub valueInitializeSetting()
+        AppGlobal.System.GetSetting(AppGlobal.DB)
+        AppGlobal.Terminal.GetSetting(AppGlobal.DB)
     End Sub
 
     Private Sub dummy2()
@@ -922,7 +924,7 @@ Public Class Login : Inherits FormBasis
         If Not AppGlobal.DB.IsCreated Then
             Return
         End If
-
+        AppGlobal.Election.GetData(AppGlobal.DB)
     End Function
 
     Private Async Function DummyRead() As Task(Of Tuple(Of ConnectResult, Exception))

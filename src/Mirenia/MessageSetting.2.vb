@@ -1275,7 +1275,7 @@ Partial Public Class MessageSetting
 
         ' The two literal True arguments are the same for every ID and cannot be supplied by
         ' stored definitions.
-        Dim val As New MessageValue(wID, name, text, show, explain, level, editShowKind, editText, editIcon, True, True, editbox, sinflg, llFlag, okfocas, style, icontype)
+        Dim val As New MessageValue(wID, MessageTypeCustomKind.GENERAL, name, text, show, explain, level, editShowKind, editText, editIcon, True, True, editbox, sinflg, llFlag, okfocas, style, icontype)
 
         ' A Nothing or empty keys array skips SetReplaceKeys. Messages without placeholders keep
         ' whatever replace keys the constructor set.

@@ -231,6 +231,8 @@ Partial Public Class SystemSetting
                 _throughGeneralKeys = { _
                     New GeneralParamKey With {.Name = "ZipCodeSearchRerated", .ID = "WKU00", .CodeI = 31, .ValueColumn = "DataI"}, _
                     New GeneralParamKey With {.Name = "MarkVotedColor", .ID = "WKU00", .CodeI = 32, .ValueColumn = "DataI"}, _
+                    New GeneralParamKey With {.Name = "HasYubinDeliveryEnd", .ID = "WKU00", .CodeI = 37, .ValueColumn = "DataI"}, _
+                    New GeneralParamKey With {.Name = "UseDeliveryKanriNo", .ID = "WKU00", .CodeI = 38, .ValueColumn = "DataI"}, _
                     New GeneralParamKey With {.Name = "OutputOpeLogToDB", .ID = WKUn0.Trim("'"c), .CodeI = 40, .ValueColumn = "DataI"} _
                 }
             End If
@@ -244,6 +246,9 @@ Partial Public Class SystemSetting
                 _throughGeneralKeysAccept = { _
                     New GeneralParamKey With {.Name = "BarcodeDirectAccept", .ID = WKUn0.Trim("'"c), .CodeI = 39, .ValueColumn = "DataI"}, _
                     New GeneralParamKey With {.Name = "OnLoadForcusControl", .ID = "WKU00", .CodeI = 33, .ValueColumn = "DataI"}, _
+                    New GeneralParamKey With {.Name = "AcceptDefaultRequest", .ID = "WKU00", .CodeI = 34, .ValueColumn = "DataI"}, _
+                    New GeneralParamKey With {.Name = "AcceptDefaultDelivery", .ID = "WKU00", .CodeI = 35, .ValueColumn = "DataI"}, _
+                    New GeneralParamKey With {.Name = "AcceptShowCityFrom", .ID = "WKU00", .CodeI = 41, .ValueColumn = "DataI"}, _
                     New GeneralParamKey With {.Name = "AcceptNoTicketAlart", .ID = "WKU00", .CodeI = 36, .ValueColumn = "DataI"} _
                 }
             End If

@@ -136,14 +136,18 @@ Public Class Engine
             End If
         End If
 
+        DateLiterals(t)
+        IdentityInsert(t)
         Dim verb = MainVerb(t)
         If FmtOnly AndAlso Not verb = "SELECT" Then Return r
         Using c = Db.CreateCommand()
             c.CommandText = TSql.Emit(t)
             c.CommandTimeout = 0
             If prms IsNot Nothing Then
-                For Each kv In prms
-                    If c.CommandText.IndexOf(kv.Key, StringComparison.OrdinalIgnoreCase) >= 0 Then c.Parameters.AddWithValue(kv.Key, If(kv.Value, DBNull.Value))
+                ' T-SQL parameter names are case-insensitive: bind under the spelling the statement uses
+                For Each pn In t.Where(Function(x) x.Kind = TK.Param).Select(Function(x) x.Text).Distinct()
+                    Dim v As Object = Nothing
+                    If prms.TryGetValue(pn, v) Then c.Parameters.AddWithValue(pn, If(v, DBNull.Value))
                 Next
             End If
             Try
@@ -215,6 +219,74 @@ Public Class Engine
         Return res
     End Function
 
+    ' col = 'yyyy/MM/dd ...' against a datetime column compares as datetime in SQL Server: the
+    ' literal is put in the stored form.
+    Private Shared ReadOnly DateLit As New Regex("^\d{4}[/-]\d{1,2}[/-]\d{1,2}( \d{1,2}:\d{1,2}(:\d{1,2}(\.\d{1,7})?)?)?$")
+    Private Sub DateLiterals(t As List(Of Tok))
+        Dim cols As HashSet(Of String) = Nothing
+        For i = 0 To t.Count - 1
+            If t(i).Kind <> TK.Str OrElse Not DateLit.IsMatch(t(i).Text) Then Continue For
+            Dim other As Tok = Nothing
+            If i >= 2 AndAlso IsCmp(t(i - 1)) Then other = t(i - 2)
+            If other Is Nothing AndAlso i + 2 < t.Count AndAlso IsCmp(t(i + 1)) AndAlso Not (i + 3 < t.Count AndAlso t(i + 3).IsOp(".")) Then other = t(i + 2)
+            If other Is Nothing AndAlso i + 4 < t.Count AndAlso IsCmp(t(i + 1)) AndAlso t(i + 3).IsOp(".") Then other = t(i + 4)
+            If other Is Nothing OrElse Not (other.Kind = TK.Word OrElse other.Kind = TK.Ident) Then Continue For
+            If cols Is Nothing Then cols = DateColumns()
+            If cols.Contains(other.Text) Then
+                Dim d = Conv.ToDate(t(i).Text)
+                If d.HasValue Then t(i) = New Tok(TK.Str, Conv.DateToText(d.Value), t(i).Sp)
+            End If
+        Next
+    End Sub
+
+    ' INSERT INTO t SELECT/VALUES without a column list skips the IDENTITY column, as SQL Server does
+    Private Sub IdentityInsert(t As List(Of Tok))
+        Dim i = t.FindIndex(Function(x) x.IsW("INSERT"))
+        If i < 0 OrElse i + 3 >= t.Count Then Return
+        Dim n = i + 1
+        If t(n).IsW("INTO") Then n += 1
+        If n + 1 >= t.Count OrElse t(n + 1).IsOp("(") OrElse Not t(n + 1).IsW("SELECT", "VALUES", "WITH") Then Return
+        Dim tbl = t(n).Text
+        Dim sql As String
+        Using c = Db.CreateCommand()
+            c.CommandText = "SELECT sql FROM main.sqlite_master WHERE type='table' AND name=@n"
+            c.Parameters.AddWithValue("@n", tbl)
+            sql = TryCast(c.ExecuteScalar(), String)
+        End Using
+        If sql Is Nothing OrElse sql.IndexOf("AUTOINCREMENT", StringComparison.OrdinalIgnoreCase) < 0 Then Return
+        Dim cols As New List(Of Tok)
+        Using c = Db.CreateCommand()
+            c.CommandText = "SELECT name FROM pragma_table_info(@n) WHERE NOT (pk = 1 AND upper(type) = 'INTEGER') ORDER BY cid"
+            c.Parameters.AddWithValue("@n", tbl)
+            Using rd = c.ExecuteReader()
+                While rd.Read()
+                    If cols.Count > 0 Then cols.Add(New Tok(TK.Op, ",", False))
+                    cols.Add(New Tok(TK.Ident, rd.GetString(0)))
+                End While
+            End Using
+        End Using
+        cols.Insert(0, New Tok(TK.Op, "(", True))
+        cols.Add(New Tok(TK.Op, ")", False))
+        t.InsertRange(n + 1, cols)
+    End Sub
+
+    Private Shared Function IsCmp(x As Tok) As Boolean
+        Return x.Kind = TK.Op AndAlso (x.Text = "=" OrElse x.Text = "<" OrElse x.Text = ">" OrElse x.Text = "<=" OrElse x.Text = ">=" OrElse x.Text = "<>" OrElse x.Text = "!=")
+    End Function
+
+    Private Function DateColumns() As HashSet(Of String)
+        Dim res As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Using c = Db.CreateCommand()
+            c.CommandText = "SELECT p.name, p.type FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table'"
+            Using rd = c.ExecuteReader()
+                While rd.Read()
+                    If TypeInfo.Parse(rd.GetString(1)).Kind = TypeKind.DateTime Then res.Add(rd.GetString(0))
+                End While
+            End Using
+        End Using
+        Return res
+    End Function
+
     Private Shared Function SafeType(rd As SqliteDataReader, i As Integer) As String
         Try
             Dim n = rd.GetDataTypeName(i)
@@ -259,6 +331,7 @@ Public Class Engine
             If (t(p).Kind = TK.Ident OrElse t(p).Kind = TK.Word) AndAlso Not t(p).IsW("CONSTRAINT", "PRIMARY", "UNIQUE", "CHECK", "FOREIGN", "INDEX") AndAlso p + 1 < t.Count AndAlso (t(p + 1).Kind = TK.Word OrElse t(p + 1).Kind = TK.Ident) Then
                 Dim tyEnd = p + 1
                 If tyEnd + 1 < t.Count AndAlso t(tyEnd + 1).IsOp("(") Then tyEnd = CloseOf(t, tyEnd + 1)
+                If t(p + 1).Kind = TK.Ident Then t(p + 1) = New Tok(TK.Word, t(p + 1).Text, True)
                 Dim k = TypeInfo.Parse(t(p + 1).Text).Kind
                 If k = TypeKind.VarChar OrElse k = TypeKind.NVarChar Then
                     t.InsertRange(tyEnd + 1, {New Tok(TK.Word, "COLLATE"), New Tok(TK.Word, "NOCASE")})

@@ -23,8 +23,11 @@ Module Program
         Dim eng As New Engine(DbPath)
         If args.Length > 2 AndAlso (fresh OrElse eng.IsEmpty) Then
             Try
+                eng.Exec("BEGIN")
                 eng.RunScript(File.ReadAllText(args(2)))
+                eng.Exec("COMMIT")
             Catch ex As Exception
+                Try : eng.Exec("ROLLBACK") : Catch : End Try
                 Console.Error.WriteLine("schema: " & ex.Message)
                 Return 1
             End Try

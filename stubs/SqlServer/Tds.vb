@@ -87,7 +87,8 @@ Public Class TdsWriter
             U16(&H9) ' nullable, updatable unknown
             ColType(t)
             Dim nm = r.Names(i)
-            If nm Is Nothing OrElse nm.Contains("(") OrElse nm.Contains(" ") Then nm = ""
+            ' an expression without an alias has no name in SQL Server
+            If nm Is Nothing OrElse nm.IndexOfAny("() '+-*/,=<>|""".ToCharArray()) >= 0 OrElse (nm.Length > 0 AndAlso Char.IsDigit(nm(0))) Then nm = ""
             If nm.Length > 128 Then nm = nm.Substring(0, 128)
             BVarchar(nm)
         Next

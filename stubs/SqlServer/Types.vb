@@ -118,6 +118,8 @@ Public Module Conv
     Public Function Plus(a As Object, b As Object) As Object
         If a Is Nothing OrElse b Is Nothing Then Return Nothing
         If TypeOf a Is String AndAlso TypeOf b Is String Then Return DirectCast(a, String) & DirectCast(b, String)
+        ' datetime + n: n days later
+        If TypeOf a Is String AndAlso DateText.IsMatch(DirectCast(a, String)) AndAlso Not TypeOf b Is String Then Return DateToText(ToDate(a).Value.AddDays(System.Convert.ToDouble(b)))
         Dim x = Num(a), y = Num(b)
         If TypeOf x Is Long AndAlso TypeOf y Is Long Then Return DirectCast(x, Long) + DirectCast(y, Long)
         Return System.Convert.ToDouble(x) + System.Convert.ToDouble(y)
@@ -160,7 +162,7 @@ Public Class TypeInfo
     Public Shared Function Parse(decl As String) As TypeInfo
         Dim t As New TypeInfo With {.Kind = TypeKind.NVarChar, .SqlName = "nvarchar", .Length = 0}
         If decl Is Nothing Then Return t
-        Dim s = decl.Trim().Trim(""""c, "["c, "]"c).ToLowerInvariant()
+        Dim s = decl.Replace("""", "").Replace("[", "").Replace("]", "").Trim().ToLowerInvariant()
         Dim args As String() = {}
         Dim p = s.IndexOf("("c)
         If p >= 0 Then
