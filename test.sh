@@ -11,4 +11,13 @@ if ! mysqladmin --silent ping > /dev/null 2>&1; then
 fi
 mysql -e "CREATE USER IF NOT EXISTS 'zh'@'127.0.0.1' IDENTIFIED BY 'zh'; GRANT ALL ON *.* TO 'zh'@'127.0.0.1'"
 export MONO_IOMAP=all
-xvfb-run -a dotnet test All.sln "$@"
+log=$(mktemp)
+set +e
+xvfb-run -a dotnet test All.sln "$@" 2>&1 | tee "$log"
+rc=${PIPESTATUS[0]}
+set -e
+# One closing line over all test assemblies.
+sed -nE 's/.* - Failed: *([0-9]+), Passed: *([0-9]+), Skipped: *([0-9]+).*/\1 \2 \3/p' "$log" |
+  awk '{f+=$1; p+=$2; s+=$3} END {printf "%d passed, %d failed, %d skipped\n", p, f, s}'
+rm -f "$log"
+exit $rc
