@@ -390,7 +390,8 @@ Namespace Mirenia
             Return blnRet
         End Function
         Private Function ログ出力フォルダ() As String
-            Return AppGlobal.System.ErrorLogDirFullPath & "\"
+            ' ReadyLogDirectory creates the folder when it is missing (StreamWriter would not).
+            Return MessageDialogError.ReadyLogDirectory(AppGlobal.System.ErrorLogDirFullPath) & "\"
         End Function
 
         ''' <summary>

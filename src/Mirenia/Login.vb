@@ -357,6 +357,7 @@ Public Class Login : Inherits FormBasis
     Private Sub valueInitializeSetting()
         AppGlobal.System.GetSetting(AppGlobal.DB)
         AppGlobal.Terminal.GetSetting(AppGlobal.DB)
+        AppGlobal.Format.GetFormatData(AppGlobal.DB)
     End Sub
 
     Private Sub dummy2()
@@ -925,6 +926,7 @@ Public Class Login : Inherits FormBasis
             Return
         End If
         AppGlobal.Election.GetData(AppGlobal.DB)
+        AppGlobal.OpeLog.ValueInitialize(AddressOf sqlHasData, AddressOf sqlExecuteUpdate)
     End Function
 
     Private Async Function DummyRead() As Task(Of Tuple(Of ConnectResult, Exception))
