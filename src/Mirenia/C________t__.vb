@@ -94,7 +94,7 @@ Public Class C連携ツールデータt投票
         msテーブルwork = "_di_投票情報"
         mBulkFmtFile = "fmtTohyo.xml"
         mDataName = DestTable
-        mDupCheckColumn = "宛名番号、選挙期日"
+        mDupCheckColumn = "投票区コード、簿冊番号、名簿頁番号、名簿行番号、選挙投票コード"
         Debug.WriteLine("C連携ツールデータt投票 New " & Now.ToString)
     End Sub
 
