@@ -457,23 +457,23 @@ Public Class Engine
         Return New StmtResult
     End Function
 
+    ' Index of the first of words outside parentheses, from start on; -1 when there is none.
+    Private Shared Function TopLevelWord(t As List(Of Tok), start As Integer, ParamArray words() As String) As Integer
+        Dim d = 0
+        For i = start To t.Count - 1
+            If t(i).IsOp("(") Then d += 1
+            If t(i).IsOp(")") Then d -= 1
+            If d = 0 AndAlso t(i).IsW(words) Then Return i
+        Next
+        Return -1
+    End Function
+
     ' UPDATE a SET ... FROM T a JOIN U b ON cond [WHERE w]  ->  UPDATE T AS a SET ... FROM U b WHERE cond AND w
     Private Sub UpdateFrom(t As List(Of Tok))
-        Dim u = -1, d = 0
-        For i = 0 To t.Count - 1
-            If t(i).IsOp("(") Then d += 1
-            If t(i).IsOp(")") Then d -= 1
-            If d = 0 AndAlso t(i).IsW("UPDATE") Then u = i : Exit For
-        Next
+        Dim u = TopLevelWord(t, 0, "UPDATE")
         If u < 0 OrElse u + 2 >= t.Count OrElse Not t(u + 2).IsW("SET") Then Return
         Dim target = t(u + 1).Text
-        Dim fromIx = -1
-        d = 0
-        For i = u + 2 To t.Count - 1
-            If t(i).IsOp("(") Then d += 1
-            If t(i).IsOp(")") Then d -= 1
-            If d = 0 AndAlso t(i).IsW("FROM") Then fromIx = i : Exit For
-        Next
+        Dim fromIx = TopLevelWord(t, u + 2, "FROM")
         If fromIx < 0 Then Return
         ' SET a.col = -> SET col =
         For i = fromIx - 1 To u + 3 Step -1
@@ -499,21 +499,9 @@ Public Class Engine
             ' only the target in FROM
             t.RemoveRange(fromIx, itemEnd - fromIx + 1)
         Else
-            Dim onIx = -1
-            d = 0
-            For i = j + 1 To t.Count - 1
-                If t(i).IsOp("(") Then d += 1
-                If t(i).IsOp(")") Then d -= 1
-                If d = 0 AndAlso t(i).IsW("ON") Then onIx = i : Exit For
-            Next
-            Dim condEnd = onIx + 1
-            d = 0
-            While condEnd < t.Count
-                If t(condEnd).IsOp("(") Then d += 1
-                If t(condEnd).IsOp(")") Then d -= 1
-                If d = 0 AndAlso t(condEnd).IsW("WHERE", "INNER", "LEFT", "JOIN", "CROSS", "ORDER", "GROUP") Then Exit While
-                condEnd += 1
-            End While
+            Dim onIx = TopLevelWord(t, j + 1, "ON")
+            Dim condEnd = TopLevelWord(t, onIx + 1, "WHERE", "INNER", "LEFT", "JOIN", "CROSS", "ORDER", "GROUP")
+            If condEnd < 0 Then condEnd = t.Count
             Dim cond = t.GetRange(onIx + 1, condEnd - onIx - 1)
             Dim whereIx = t.FindIndex(condEnd, Function(x) x.IsW("WHERE"))
             If whereIx >= 0 Then
