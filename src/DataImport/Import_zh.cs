@@ -121,12 +121,11 @@ FROM provider;";
         /// </summary>
         public static string GetItemUnit()
         {
-            // A null unit falls through to ELSE and stays null, because CASE WHEN NULL never
-            // matches. Only an empty unit becomes the default unit.
+            // A null or empty unit becomes the default unit.
             return @"SELECT 
 a.code AS item_no,
 '*' AS branch_no,
-(case b.unit when NULL then '件' when '' then '件' ELSE b.unit END) AS unit_no, 
+(case ifnull(b.unit,'') when '' then '件' ELSE b.unit END) AS unit_no, 
 'P' AS flag,
 a.amount AS unit_factor,
 '订货单位须转化' AS memo,

@@ -496,9 +496,8 @@ namespace DataImport
             DataTable tableFail = new DataTable();
             #region 匹配根据类型，从json文件匹配数据
             string strJson = ReadTxt(DataImportParm.TxtPath + @"\josn.txt");
-            // ReadTxt has already joined the lines. Removing every space here also removes spaces
-            // inside the values.
-            strJson = strJson.Replace(" ", "").Replace("\r\n", "");
+            // ReadTxt has already joined the lines.
+            strJson = strJson.Replace("\r\n", "");
             // An empty or unreadable file gives an empty table, which still gets the key, message
             // and dictionary columns added below.
             if (strJson.Length > 0)
@@ -509,7 +508,7 @@ namespace DataImport
                 Newtonsoft.Json.Linq.JObject JsonDataResData = Newtonsoft.Json.JsonConvert.DeserializeObject<Newtonsoft.Json.Linq.JObject>(JsonDataRes["data"].ToString());
                 string page = JsonDataResData["page"].ToString();
                 string totalPage = JsonDataResData["totalPage"].ToString();
-                tableFail = DataTableHelper.JsonToTable(JsonDataResData["results"].ToString().Replace(" ", "").Replace("\r\n", ""));
+                tableFail = DataTableHelper.JsonToTable(JsonDataResData["results"].ToString().Replace("\r\n", ""));
                 DataImportParm.IniFile = Application.StartupPath + @"\DataImport.ini";
                 Lib_Common.IniHelper iniHelper = new Lib_Common.IniHelper(DataImportParm.IniFile);
                 // The paging and result fields of the reply are kept in the Card section of

@@ -95,7 +95,7 @@ namespace DataImport.Tests
             Assert.Contains("ret=1", back);
             Assert.Contains("page=1", back);
             Assert.Contains("totalPage=2", back);
-            Assert.Equal(new[] { "transId\tfailMsg\titem_no\titem_barcode", "5\tbadprice\tA1\t", "6\tnosup\tA2\t" },
+            Assert.Equal(new[] { "transId\tfailMsg\titem_no\titem_barcode", "5\tbad price\tA1\t", "6\tno sup\tA2\t" },
                 File.ReadAllLines(Path.Combine(pos, "xlstotxtfile", "副条码档案.txt"), Encoding.Default));
         }
 
@@ -104,7 +104,7 @@ namespace DataImport.Tests
         {
             Txt("cleandata", "josn.txt", Json);
             Assert.Contains("ret=1", Run("cleantxt|Unit"));
-            Assert.Equal(new[] { "transId\tfailMsg\tunit_name\tdisplay_flag\titem_no", "5\tbadprice\t\t\tA1", "6\tnosup\t\t\tA2" },
+            Assert.Equal(new[] { "transId\tfailMsg\tunit_name\tdisplay_flag\titem_no", "5\tbad price\t\t\tA1", "6\tno sup\t\t\tA2" },
                 File.ReadAllLines(Path.Combine(pos, "cleandata", "单位档案.txt"), Encoding.Default));
         }
 

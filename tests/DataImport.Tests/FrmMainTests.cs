@@ -55,11 +55,19 @@ namespace DataImport.Tests
         public void ItemsWriteEveryItemNotDeleted()
         {
             var rows = Run("Item", "商品档案.txt");
-            Assert.Equal(new[] { "1001", "1002", "2001" }, rows.Select(r => r["item_no"]).OrderBy(s => s));
+            Assert.Equal(new[] { "1001", "1002", "2001", "2002" }, rows.Select(r => r["item_no"]).OrderBy(s => s));
             var disabled = rows.Single(r => r["item_no"] == "1002");
             Assert.Equal("0", disabled["display_flag"]);
             Assert.Equal("6902", disabled["item_subno"]);
             Assert.Equal("雪碧", disabled["item_name"]);
+        }
+
+        [Fact]
+        public void ItemUnitsGiveDefaultUnitForNullUnit()
+        {
+            var rows = Run("ItemUnit", "多包装档案.txt");
+            Assert.Equal("箱", rows.Single(r => r["item_no"] == "1001")["unit_no"]);
+            Assert.Equal("件", rows.Single(r => r["item_no"] == "1002")["unit_no"]);
         }
 
         [Fact]
