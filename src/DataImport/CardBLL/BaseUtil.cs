@@ -23,10 +23,10 @@ namespace DataImport.CardBLL
             try
             {
 
-                // A number written in scientific notation such as 1.2E+5 gives 0 rather than
-                // 120000, and any value that will not convert also gives 0, so a 0 result may mean
+                // A number written in scientific notation such as 1.2E+5 gives 120000, and any
+                // value that will not convert gives 0, so a 0 result may mean
                 // bad input.
-                if (data.ToString().Contains("E+") || data.ToString().Contains("E-")) { v = 0; }
+                if (data.ToString().Contains("E+") || data.ToString().Contains("E-")) { v = decimal.Parse(data.ToString(), System.Globalization.NumberStyles.Float); }
                 else
                 {
                     v = Convert.ToDecimal(data);
