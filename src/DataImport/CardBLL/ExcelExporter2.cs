@@ -225,7 +225,7 @@ namespace DataImport.CardBLL
                 ShowMessage("数据转换完成，正在应用全局样式");
                 // Starts one row above the data so the last header row is aligned too. The extra
                 // row in the count covers the totals row.
-                SetHorizontalAlignment(firstCells, cols, curindex - 1, dt.Rows.Count + 1);
+                SetHorizontalAlignment(firstCells, cols, Math.Max(curindex - 1, 0), dt.Rows.Count + 1);
 
                 Aspose.Cells.Style style1 = GetBorderStyle();
                 firstCells.CreateRange(0, 0, rowtotalNum, dt.Columns.Count).ApplyStyle(style1, new Aspose.Cells.StyleFlag() { Borders = true, FontName = true });
@@ -262,7 +262,7 @@ namespace DataImport.CardBLL
             var lcell = sheet0.LastCell;
             // If no header cell reads "transId", column 0 is taken as the id column.
             int findFirstRow = 0;
-            for (int i = 0; i < lcell.Column; i++)
+            for (int i = 0; i <= lcell.Column; i++)
             {
                 if (title.GetCellOrNull(i).DisplayStringValue == "transId")//找到首行TransID
                 {
@@ -287,7 +287,7 @@ namespace DataImport.CardBLL
                 {
                     //有对应的ID号，可以写入
                     //遍历生成行数据到excel
-                    for (int j = 0; j < lcell.Column; j++)
+                    for (int j = 0; j <= lcell.Column; j++)
                     {
                         var stitile = title.GetCellOrNull(j);//获取表头单元格
 
@@ -300,7 +300,11 @@ namespace DataImport.CardBLL
                         // The id column is left as the template had it.
                         if (ss != "transId")
                         {
-                            if (TransIds[0].Table.Columns[ss].DataType == typeof(int))
+                            if (odata is DBNull)
+                            {
+                                row.GetCellOrNull(j).PutValue("");
+                            }
+                            else if (TransIds[0].Table.Columns[ss].DataType == typeof(int))
                             {
                                 // Integers are written as doubles so Excel stores a number, not
                                 // text.
@@ -545,7 +549,7 @@ namespace DataImport.CardBLL
                     }
                     if (string.IsNullOrWhiteSpace(colbaseinfo.Caption2))
                     {
-                        cells.Merge(3, j, 2, 1);
+                        cells.Merge(rowindex, j, 2, 1);
                         cells[rowindex, j].PutValue(colbaseinfo.Caption);
                         cells[rowindex, j].SetStyle(curStyle);
                         rowName = j;
@@ -751,6 +755,8 @@ namespace DataImport.CardBLL
                                     cell[indexrow, colIndex].PutValue(data);
                                 }
                             }
+                            //重置样式
+                            style = new Aspose.Cells.Style();
                         }
                         colIndex++;
                     }
