@@ -28,6 +28,7 @@ namespace DataImport
         private string _role;
         private HashSet<string> _skipTables = new HashSet<string>();
         private int _maxThreads = 5;
+        private volatile Exception _threadError;
 
         private int _pocetTabulek;
         private int _pocetTabulekZprac;
@@ -362,6 +363,7 @@ namespace DataImport
             }
 
             jobStartTime = DateTime.Now;
+            _threadError = null;
             List<Thread> qIm = new List<Thread>();
 
             for (int i = 0; i < dbTables.Length; i++)
@@ -427,6 +429,8 @@ namespace DataImport
                 }
                 qIm.RemoveAt(0);
             }
+            if (_threadError != null)
+                throw new Exception("Import tabulky se nezdařil", _threadError);
             jobStartTime = DateTime.Now;
             // Kontrola: pocty radku tabulek                        
             if (!bWorker.CancellationPending)
@@ -562,7 +566,14 @@ namespace DataImport
         {
             return () =>
             {
-                DoImportTable(dataSource, dbName, dbTable);
+                try
+                {
+                    DoImportTable(dataSource, dbName, dbTable);
+                }
+                catch (Exception ex)
+                {
+                    _threadError = ex;
+                }
             };
         }
 
