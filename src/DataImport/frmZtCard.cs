@@ -110,9 +110,9 @@ namespace DataImport
             catch (Exception ex) 
             {
                 ImportLog.LogInfo("界面初始化失败!" + ex.Message); 
-                // errmsg may still be empty here, and the closing handler then turns empty into
-                // "1", so a load exception reports success.
-                Returns = errmsg;
+                // errmsg may still be empty here, and the closing handler turns empty into "1",
+                // so the exception message is used instead.
+                Returns = string.IsNullOrEmpty(errmsg) ? "界面初始化失败!" + ex.Message : errmsg;
                 FunOk();
             }
 
