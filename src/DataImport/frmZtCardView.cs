@@ -131,7 +131,7 @@ namespace DataImport
         /// </summary>
         private void frmZtCardView_FormClosing(object sender, FormClosingEventArgs e)
         {
-            if (Returns == "")
+            if (string.IsNullOrEmpty(Returns))
             {
                 Returns = "1";
             }
