@@ -279,7 +279,7 @@ Friend Class DatabaseOperateJet :Implements IDatabaseOperate
                         ' and about 1.5 s of waiting. After that the provider's own message is
                         ' reported.
                         If (intCnt < 3) Then
-                            Threading.Thread.Sleep(500)
+                            Threading.Thread.Sleep(Database.UPDATE_RETRY_SLEEP)
                             intCnt = intCnt + 1
                             ' Continue Do still runs Finally, which disposes the adapter. Each
                             ' attempt builds a new adapter and a new table.

@@ -11,7 +11,7 @@ Partial Public Class MessageSetting
     Private Function getDefaultShowKind(ByRef intID As MessageID) As MessageShowKind
 
         'CASE 0 TO 999
-        If intID >= 0 And intID < 1000 Then
+        If intID >= ID_MIN_PERSON And intID < ID_MIN_SEARCH Then
             ' An ID matches only inside the block whose number range holds its value. Listing it
             ' in another block's Select never matches, and the ID falls through to NONE.
             Select Case intID
@@ -46,7 +46,7 @@ Partial Public Class MessageSetting
         End If
 
         'CASE 1000 TO 1999
-        If intID >= 1000 And intID < 2000 Then
+        If intID >= ID_MIN_SEARCH And intID < ID_MIN_ACCEPT Then
 
             Select Case intID
                 Case MessageID.SEARCHINF抽出件数過多 _
@@ -91,7 +91,7 @@ Partial Public Class MessageSetting
         End If
 
         'CASE 2000 TO 2999
-        If intID >= 2000 And intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And intID < ID_MIN_PRINT Then
 
             Select Case intID
 
@@ -212,7 +212,7 @@ Partial Public Class MessageSetting
 
 
         'CASE 3000 TO 3999
-        If intID >= 3000 And intID < 4000 Then
+        If intID >= ID_MIN_PRINT And intID < ID_MIN_OTHER Then
 
             Select Case intID
 
@@ -252,7 +252,7 @@ Partial Public Class MessageSetting
 
         ' The same half-open pattern applies here: 4000 through 4999, with 5000 and above falling
         ' to NONE.
-        If intID >= 4000 And intID < 5000 Then
+        If intID >= ID_MIN_OTHER And intID < ID_MIN_OTHER + ID_STEP Then
             Select Case intID
 
                 Case MessageID.OTHERQUS画面消去確認ESC _

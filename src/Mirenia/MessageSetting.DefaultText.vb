@@ -15,7 +15,7 @@ Partial Public Class MessageSetting
         '*********************************
         ' 人物情報表示
         '*********************************
-        If intID >= 0 And intID < 1000 Then
+        If intID >= ID_MIN_PERSON And intID < ID_MIN_SEARCH Then
             ' IDs are routed by numeric range before the Select, so each MessageID member must be
             ' numbered inside its group's block. For example, an ACCEPT member given the value
             ' 1500 enters only the search block, matches no Case there and comes back empty.
@@ -55,7 +55,7 @@ Partial Public Class MessageSetting
         '*********************************
         ' 検索
         '*********************************
-        If intID >= 1000 And intID < 2000 Then
+        If intID >= ID_MIN_SEARCH And intID < ID_MIN_ACCEPT Then
             ' Search IDs occupy 1000 to 1999. An ID here with no Case falls through the later
             ' range checks and returns empty.
             Select Case intID
@@ -120,7 +120,7 @@ Partial Public Class MessageSetting
         '*********************************
         ' 受付
         '*********************************
-        If intID >= 2000 And intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And intID < ID_MIN_PRINT Then
             ' Accept IDs occupy 2000 to 2999.
             Select Case intID
                 Case MessageID.ACCEPTINF受付完了期日前 : Return "期日前投票を受付しました。"
@@ -289,7 +289,7 @@ Partial Public Class MessageSetting
         '*********************************
         ' 印刷
         '*********************************
-        If intID >= 3000 And intID < 4000 Then
+        If intID >= ID_MIN_PRINT And intID < ID_MIN_OTHER Then
             ' Print IDs occupy 3000 to 3999.
             Select Case intID
                 Case MessageID.PRINTQUSラベル実行バーコード : Return "ラベル印刷を実行しますか？"
@@ -324,7 +324,7 @@ Partial Public Class MessageSetting
         '*********************************
         ' その他
         '*********************************
-        If intID >= 4000 And intID < 5000 Then
+        If intID >= ID_MIN_OTHER And intID < ID_MIN_OTHER + ID_STEP Then
             ' Other IDs occupy 4000 to 4999, the last range checked. Anything above it returns
             ' empty.
             Select Case intID

@@ -14,8 +14,8 @@ Partial Public Class MessageSetting
         '-----------------------------------------------------------
         ' 個人情報メッセージ系（0～1000）
         '-----------------------------------------------------------
-        If intID >= 0 And _
-           intID < 1000 Then
+        If intID >= ID_MIN_PERSON And _
+           intID < ID_MIN_SEARCH Then
 
             ' VB Select Case never falls through. A Case with no body matches, does nothing and
             ' leaves the Select, so that ID ends with EDIT_LOCK_LEVEL, not the 90 of the next
@@ -58,8 +58,8 @@ Partial Public Class MessageSetting
         '-----------------------------------------------------------
         ' 検索メッセージ系（1000～2000）
         '-----------------------------------------------------------
-        If intID >= 1000 And _
-           intID < 2000 Then
+        If intID >= ID_MIN_SEARCH And _
+           intID < ID_MIN_ACCEPT Then
 
             ' Only the Cases with their own Return 90 become editable. Each empty Case above them
             ' stays at EDIT_LOCK_LEVEL.
@@ -111,8 +111,8 @@ Partial Public Class MessageSetting
         '-----------------------------------------------------------
         ' 受付メッセージ系（2000～3000）
         '-----------------------------------------------------------
-        If intID >= 2000 And _
-           intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And _
+           intID < ID_MIN_PRINT Then
 
             ' Every ID here stays at EDIT_LOCK_LEVEL except the three with their own Return 90.
             ' ACCEPTQUS受付実施投票事由 is only the last of a long run of empty Cases.
@@ -223,8 +223,8 @@ Partial Public Class MessageSetting
         '-----------------------------------------------------------
         ' ラベル印刷メッセージ系（3000～4000）
         '-----------------------------------------------------------
-        If intID >= 3000 And _
-           intID < 4000 Then
+        If intID >= ID_MIN_PRINT And _
+           intID < ID_MIN_OTHER Then
 
             ' No Case here returns a value, so every label printing ID stays at EDIT_LOCK_LEVEL.
             Select Case intID
@@ -253,8 +253,8 @@ Partial Public Class MessageSetting
         '-----------------------------------------------------------
         ' その他メッセージ系（4000～5000）
         '-----------------------------------------------------------
-        If intID >= 4000 And _
-           intID < 5000 Then
+        If intID >= ID_MIN_OTHER And _
+           intID < ID_MIN_OTHER + ID_STEP Then
 
             ' Only the IDs with their own Return 90 become editable. For example, OTHERQUS編集破棄画面終了
             ' stays at EDIT_LOCK_LEVEL even though OTHERINFバーコード読取受付 follows it.
@@ -312,8 +312,8 @@ Partial Public Class MessageSetting
 
         ' Only the two household return questions give False. Every other ID, including one
         ' outside all ranges, gives True.
-        If intID >= 2000 And _
-           intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And _
+           intID < ID_MIN_PRINT Then
 
             Select Case intID
                 Case ACCEPTQUS受付実施返戻世帯
@@ -337,8 +337,8 @@ Partial Public Class MessageSetting
 
         ' Only PERSONINFメモ gives False for text. The household return questions, which are locked
         ' for icon and background, still give True here.
-        If intID >= 0 And _
-           intID < 1000 Then
+        If intID >= ID_MIN_PERSON And _
+           intID < ID_MIN_SEARCH Then
 
             Select Case intID
                 Case PERSONINFメモ
@@ -360,8 +360,8 @@ Partial Public Class MessageSetting
 
         ' The icon and background checks share one rule: False for PERSONINFメモ and for the two
         ' household return questions.
-        If intID >= 0 And _
-           intID < 1000 Then
+        If intID >= ID_MIN_PERSON And _
+           intID < ID_MIN_SEARCH Then
 
             Select Case intID
                 Case PERSONINFメモ
@@ -371,8 +371,8 @@ Partial Public Class MessageSetting
 
         ' The range checks in this function work independently, so an ID can only match the block
         ' whose range contains it.
-        If intID >= 2000 And _
-        intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And _
+        intID < ID_MIN_PRINT Then
 
             Select Case intID
                 Case ACCEPTQUS受付実施返戻世帯
@@ -396,8 +396,8 @@ Partial Public Class MessageSetting
 
         ' Keep this list the same as the one in getEditIcon. Both lock PERSONINFメモ and the two
         ' household return questions.
-        If intID >= 0 And _
-           intID < 1000 Then
+        If intID >= ID_MIN_PERSON And _
+           intID < ID_MIN_SEARCH Then
 
             Select Case intID
                 Case PERSONINFメモ
@@ -405,8 +405,8 @@ Partial Public Class MessageSetting
             End Select
         End If
 
-        If intID >= 2000 And _
-        intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And _
+        intID < ID_MIN_PRINT Then
 
             Select Case intID
                 Case ACCEPTQUS受付実施返戻世帯

@@ -8,7 +8,7 @@ Partial Public Class MessageSetting
     Private Function getExplanation(ByRef intID As MessageID) As String
         ' The range test only decides which Select runs. A Case label whose enum value lies
         ' outside its block's range can never be reached.
-        If intID >= 0 And intID < 1000 Then
+        If intID >= ID_MIN_PERSON And intID < ID_MIN_SEARCH Then
             'option/infのID(0～999)
             Select Case intID
                 Case MessageID.PERSONINFメモ
@@ -51,7 +51,7 @@ Partial Public Class MessageSetting
             End Select
         End If
 
-        If intID >= 1000 And intID < 2000 Then
+        If intID >= ID_MIN_SEARCH And intID < ID_MIN_ACCEPT Then
             'search/inf/queのID(1000～1999)
             Select Case intID
                 ' Empty Case labels are IDs with no explanation. Each exits the Select, passes the
@@ -114,7 +114,7 @@ Partial Public Class MessageSetting
             End Select
         End If
 
-        If intID >= 2000 And intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And intID < ID_MIN_PRINT Then
             'accept/inf/queのID(2000～2999)
             Select Case intID
                 Case MessageID.ACCEPTINF受付完了期日前
@@ -224,7 +224,7 @@ Partial Public Class MessageSetting
         End If
 
         ' No print ID has an explanation, so every ID in 3000–3999 returns String.Empty.
-        If intID >= 3000 And intID < 4000 Then
+        If intID >= ID_MIN_PRINT And intID < ID_MIN_OTHER Then
             'print/inf/queのID(3000～3999)
             Select Case intID
                 Case MessageID.PRINTQUSラベル実行バーコード
@@ -248,7 +248,7 @@ Partial Public Class MessageSetting
             End Select
         End If
 
-        If intID >= 4000 And intID < 5000 Then
+        If intID >= ID_MIN_OTHER And intID < ID_MIN_OTHER + ID_STEP Then
             'other/inf/queのID(4000～4999)
             Select Case intID
                 ' The F3, F4 and ESC texts describe one situation and differ only in the clearing

@@ -29,7 +29,7 @@ Partial Public Class MessageSetting
     Private Function getIsAlert(ByRef intID As MessageID) As Boolean
         Dim intValue As Int32
         intValue = CInt(intID)
-        If intValue >= 0 And intValue < 1000 Then
+        If intValue >= ID_MIN_PERSON And intValue < ID_MIN_SEARCH Then
             ' Visual Basic Case blocks never fall through, so a stacked empty Case line ends the
             ' Select and reaches the Return after End Select. Here only PERSONINFメモ returns False,
             ' and every other ID from 0 to 999 returns True.
@@ -51,7 +51,7 @@ Partial Public Class MessageSetting
             End Select
             'エラーメッセージを返す
             Return True
-        ElseIf intValue >= 1000 And intValue < 2000 Then
+        ElseIf intValue >= ID_MIN_SEARCH And intValue < ID_MIN_ACCEPT Then
             ' Only Case lines with their own Return True make an alert. An empty Case line, such
             ' as SEARCHINF抽出なし単身世帯, and any ID not listed fall through to Return False.
             Select Case intID
@@ -104,7 +104,7 @@ Partial Public Class MessageSetting
             End Select
             'エラーメッセージを返す
             Return False
-        ElseIf intValue >= 2000 And intValue < 3000 Then
+        ElseIf intValue >= ID_MIN_ACCEPT And intValue < ID_MIN_PRINT Then
             ' The same rule applies in this range. ACCEPTQUS交付日が受理日と同一 and ACCEPTINF選挙未選択 have
             ' empty bodies, so they return False even though they sit next to alert cases.
             Select Case intID
@@ -240,7 +240,7 @@ Partial Public Class MessageSetting
             End Select
             'エラーメッセージを返す
             Return False
-        ElseIf intValue >= 3000 And intValue < 4000 Then
+        ElseIf intValue >= ID_MIN_PRINT And intValue < ID_MIN_OTHER Then
             Select Case intID
                 Case MessageID.PRINTQUSラベル実行バーコード
                 Case MessageID.PRINTQUSラベル実行宛名施設
@@ -264,7 +264,7 @@ Partial Public Class MessageSetting
             End Select
             'エラーメッセージを返す
             Return False
-        ElseIf intValue >= 4000 And intValue < 5000 Then
+        ElseIf intValue >= ID_MIN_OTHER And intValue < ID_MIN_OTHER + ID_STEP Then
 
             Select Case intID
 

@@ -14,7 +14,7 @@ Partial Public Class MessageSetting
         ' Each thousand-range block only tests members of one family. An ID can only match if its
         ' enum value falls inside the range of its block. A PERSONINF member numbered outside
         ' 0–999 would skip this Select and end up with String.Empty.
-        If intID >= 0 And intID < 1000 Then
+        If intID >= ID_MIN_PERSON And intID < ID_MIN_SEARCH Then
             ' VB Select Case does not fall through. A Case line with no statements below it
             ' matches, does nothing, and leaves the Select. Control then runs on to the final
             ' Return String.Empty rather than taking the title of the next Case.
@@ -51,7 +51,7 @@ Partial Public Class MessageSetting
 
         ' SEARCH IDs lie in 1000–1999. Only the IDs that have a Return below get a title. Every
         ' empty Case here yields String.Empty.
-        If intID >= 1000 And intID < 2000 Then
+        If intID >= ID_MIN_SEARCH And intID < ID_MIN_ACCEPT Then
             Select Case intID
                 Case MessageID.SEARCHINF条件未設定
                 Case MessageID.SEARCHINF再検索未設定
@@ -100,7 +100,7 @@ Partial Public Class MessageSetting
 
         ' Within the ACCEPT range only 受付完了期日前, 受付完了当日, 受付実施投票事由 and 受付実施受付不可あり have titles. Every
         ' other Case listed here yields String.Empty.
-        If intID >= 2000 And intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And intID < ID_MIN_PRINT Then
 
             Select Case intID
                 Case MessageID.ACCEPTINF受付完了期日前
@@ -220,7 +220,7 @@ Partial Public Class MessageSetting
 
 
         ' No PRINT ID has a title, so this whole block always leads to String.Empty.
-        If intID >= 3000 And intID < 4000 Then
+        If intID >= ID_MIN_PRINT And intID < ID_MIN_OTHER Then
             Select Case intID
                 Case MessageID.PRINTQUSラベル実行バーコード
                 Case MessageID.PRINTQUSラベル実行宛名施設
@@ -246,7 +246,7 @@ Partial Public Class MessageSetting
 
         ' In the OTHER range only the screen-clear confirmations and the two barcode messages have
         ' titles.
-        If intID >= 4000 And intID < 5000 Then
+        If intID >= ID_MIN_OTHER And intID < ID_MIN_OTHER + ID_STEP Then
             Select Case intID
                 Case MessageID.OTHERQUS画面消去確認F3
                     Return "受付を行わずにF3の消去処理を実施"
@@ -299,7 +299,7 @@ Partial Public Class MessageSetting
     ''' </summary>
     Private Function getReplaceFixKey(ByRef intID As MessageID) As String()
 
-        If intID >= 0 And intID < 1000 Then
+        If intID >= ID_MIN_PERSON And intID < ID_MIN_SEARCH Then
             Select Case intID
                 Case MessageID.PERSONINF新住所地未登録
                     Return New String() {KEYFIX新住所地}
@@ -318,7 +318,7 @@ Partial Public Class MessageSetting
     ''' </summary>
     Private Function getReplaceKey(ByRef intID As MessageID) As String()
 
-        If intID >= 0 And intID < 1000 Then
+        If intID >= ID_MIN_PERSON And intID < ID_MIN_SEARCH Then
             Select Case intID
                 ' PERSONINFメモ, 受付済 and 新住所地未登録 have no body here, so they get no bracketed keys.
                 ' 新住所地未登録 gets its key only from getReplaceFixKey.
@@ -341,7 +341,7 @@ Partial Public Class MessageSetting
             End Select
         End If
 
-        If intID >= 1000 And intID < 2000 Then
+        If intID >= ID_MIN_SEARCH And intID < ID_MIN_ACCEPT Then
             Select Case intID
                 ' Only SEARCHINF日付不正 returns KEY項目名 here. 条件未設定 and 再検索未設定 have empty bodies and
                 ' get an empty array.
@@ -393,7 +393,7 @@ Partial Public Class MessageSetting
         End If
 
 
-        If intID >= 2000 And intID < 3000 Then
+        If intID >= ID_MIN_ACCEPT And intID < ID_MIN_PRINT Then
 
             Select Case intID
                 Case MessageID.ACCEPTINF受付完了期日前
@@ -552,7 +552,7 @@ Partial Public Class MessageSetting
             End Select
         End If
 
-        If intID >= 3000 And intID < 4000 Then
+        If intID >= ID_MIN_PRINT And intID < ID_MIN_OTHER Then
             Select Case intID
                 Case MessageID.PRINTQUSラベル実行バーコード
                 Case MessageID.PRINTQUSラベル実行宛名施設
@@ -577,7 +577,7 @@ Partial Public Class MessageSetting
             End Select
         End If
 
-        If intID >= 4000 And intID < 5000 Then
+        If intID >= ID_MIN_OTHER And intID < ID_MIN_OTHER + ID_STEP Then
             Select Case intID
 
                 ' Each F-key confirmation pairs the process key with its own clear-key token. The

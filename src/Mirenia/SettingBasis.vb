@@ -111,7 +111,7 @@ Public Class SettingBasis
 					' This waits 500 ms between attempts. ExecuteSql throws once intRetryCount
 					' reaches 3, so lock errors give at most four attempts and about 1.5 s of
 					' waiting.
-					Call System.Threading.Thread.Sleep(500)
+					Call System.Threading.Thread.Sleep(Database.UPDATE_RETRY_SLEEP)
 				End If
 			End While
 		Catch exDbAc As ExceptionDbUpdate
@@ -261,7 +261,7 @@ Public Class SettingBasis
 			Dim strErrTitle As String
 			' Only the first provider error decides the handling.
 			Select Case exOleDB.Errors(0).NativeError
-			Case -544083682			'このレコードは使用できません、問題をフォームから削除ボタンを押して解決してください。
+			Case DatabaseOperateJet.NATIVE_ERR_MDBLOCKED			'このレコードは使用できません、問題をフォームから削除ボタンを押して解決してください。
 				' Returning False without an exception makes ActionSave roll back, wait and retry.
 				' Retries 0, 1 and 2 do this, and retry 3 raises the error.
 				If intRetryCount < 3 Then
@@ -271,13 +271,13 @@ Public Class SettingBasis
 					exErrUpdate = New ExceptionDbUpdate(strErrTitle, exOleDB, strCommand)
 					blnContinue = False
 				End If
-			Case -105121349			'同じ名前はすでに登録されています。入力をし直してください。
+			Case DatabaseOperateJet.NATIVE_ERR_VIOLATE_UNIQ_CONSTRAINT			'同じ名前はすでに登録されています。入力をし直してください。
 				strErrTitle = "更新しようとしている設定が変更されている可能性があります。↓" _
 							& My.Resources.Resources.Title _
 							& "の再起動を行って状態を確認してください。"
 				exErrUpdate = New ExceptionDbUpdate(strErrTitle, exOleDB, strCommand)
 				blnContinue = False
-			Case -67306500			'ネットワークエラーが発生しました。DB3670:現在ロックされているため、データベース'@@@'を使用できません。
+			Case DatabaseOperateJet.NATIVE_ERR_MDBBLOKEN			'ネットワークエラーが発生しました。DB3670:現在ロックされているため、データベース'@@@'を使用できません。
 				If intRetryCount < 3 Then
 					blnContinue = False
 				Else

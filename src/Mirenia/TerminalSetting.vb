@@ -1488,7 +1488,7 @@ Public Class TerminalSetting
                         bucketState = DataRowVersion.Current
                         Return True
                     Else
-                        System.Threading.Thread.Sleep(500)
+                        System.Threading.Thread.Sleep(Database.UPDATE_RETRY_SLEEP)
                     End If
                 Next
 

@@ -397,7 +397,7 @@ Public Class clsBa7nIf
         End If
         If status = 0 Then
             ' A nonzero device result replaces the status and is then reported like a DLL error.
-            If resp.m_Result <> 0 Then
+            If resp.m_Result <> RESULT_OK Then
                 status = resp.m_Result
             End If
         End If
@@ -430,7 +430,7 @@ Public Class clsBa7nIf
             status = BA7N_Request(func, LEN_SETTING, resp, LEN_RESPONSE)
         End If
         If status = 0 Then
-            If resp.m_Result <> 0 Then
+            If resp.m_Result <> RESULT_OK Then
                 status = resp.m_Result
             End If
         End If
@@ -493,7 +493,7 @@ Public Class clsBa7nIf
             status = BA7N_Request(mode, LEN_MODE, resp, LEN_RESPONSE)
         End If
         If status = 0 Then
-            If resp.m_Result <> 0 Then
+            If resp.m_Result <> RESULT_OK Then
                 status = resp.m_Result
             End If
         End If
@@ -527,7 +527,7 @@ Public Class clsBa7nIf
             status = BA7N_Request(info, LEN_SERVICEINFO, resp, LEN_RESPONSE)
         End If
         If status = 0 Then
-            If resp.m_Result <> 0 Then
+            If resp.m_Result <> RESULT_OK Then
                 status = resp.m_Result
             End If
         End If
@@ -560,7 +560,7 @@ Public Class clsBa7nIf
             status = BA7N_Request(app, LEN_APPINFO, resp, LEN_RESPONSE)
         End If
         If status = 0 Then
-            If resp.m_Result <> 0 Then
+            If resp.m_Result <> RESULT_OK Then
                 status = resp.m_Result
             End If
         End If
