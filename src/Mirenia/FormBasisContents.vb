@@ -1132,7 +1132,7 @@ LOOP_S01:
 
             For intCnt As Integer = 0 To Mstバーコード名簿区分.Length - 1
 
-                Mstバーコード名簿区分(intCnt).Text = (CType(Mstバーコード名簿区分(intCnt).Code, Integer)).ToString.PadLeft(intCodeLen, CType("0", Char))
+                Mstバーコード名簿区分(intCnt).Text = Mstバーコード名簿区分(intCnt).Code.ToString.PadLeft(intCodeLen, CType("0", Char))
 
             Next
 
@@ -1147,11 +1147,11 @@ LOOP_S01:
 
                     If intCnt > 0 Then
 
-                        strSQL = strSQL & CType(",'" & Mstバーコード名簿区分(intCnt).Code & "'", String)
+                        strSQL = strSQL & ",'" & Mstバーコード名簿区分(intCnt).Code & "'"
 
                     Else
 
-                        strSQL = strSQL & CType("'" & Mstバーコード名簿区分(intCnt).Code & "'", String)
+                        strSQL = strSQL & "'" & Mstバーコード名簿区分(intCnt).Code & "'"
 
                     End If
 
@@ -1181,7 +1181,7 @@ LOOP_S02:
 
                         For intCnt2 As Integer = 0 To Mstバーコード名簿区分.Length - 1 Step 1
 
-                            If intCode = CType(Mstバーコード名簿区分(intCnt2).Code, Integer) Then
+                            If intCode = Mstバーコード名簿区分(intCnt2).Code Then
 
                                 Mstバーコード名簿区分(intCnt2).Text = (FormBasis.GetString(dt.Rows(intCnt).Item("ホストコード"))).Trim.PadLeft(intCodeLen, CType("0", Char))
 
@@ -1313,7 +1313,7 @@ LOOP_S02:
         Select Case enmKind
             Case BarcodeItemKind.IRREGULAR
 
-                strResultSQL = strResultSQL & "d.[バーコード]=" & CType("'" & strCode.Replace("'", "''") & "'", String)
+                strResultSQL = strResultSQL & "d.[バーコード]=" & "'" & strCode.Replace("'", "''") & "'"
 
             Case BarcodeItemKind.投票区コード
 
@@ -1322,7 +1322,7 @@ LOOP_S02:
                     strDataDetail = strDataDetail.PadLeft(AppGlobal.System.PlacePollsCode, "0")
                 End If
 
-                strResultSQL = strResultSQL & "d.[投票区コード]=" & CType("'" & strDataDetail.Replace("'", "''") & "'", String)
+                strResultSQL = strResultSQL & "d.[投票区コード]=" & "'" & strDataDetail.Replace("'", "''") & "'"
 
             Case BarcodeItemKind.執行日西暦
 
@@ -1373,7 +1373,7 @@ LOOP_S02:
 
                         Case BarcodeItemKind.自治体コード
                         Case BarcodeItemKind.名簿区分
-                            strResultSQL = strResultSQL & "d.[名簿区分]=" & CType("'" & r_DATA.ToString & "'", String)
+                            strResultSQL = strResultSQL & "d.[名簿区分]=" & "'" & r_DATA.ToString & "'"
                         Case Else
                     End Select
 
@@ -1609,7 +1609,7 @@ LOOP_S02:
 
                 '投票区の項目ありの場合
 
-                strNumber = CType(FormBasis.GetString(datVoter.Item("投票区コード")), String).Trim.PadLeft(AppGlobal.System.PlacePollsCode, CType("0", Char))
+                strNumber = FormBasis.GetString(datVoter.Item("投票区コード")).Trim.PadLeft(AppGlobal.System.PlacePollsCode, CType("0", Char))
                 bolFileld = True
 
             End If
@@ -1632,7 +1632,7 @@ LOOP_S02:
                 Next
 
                 Dim intBook As Integer = FormBasis.GetInteger(datVoter.Item("簿冊番号"))
-                Dim strBinding As String = intBook.ToString(CType("d" & intLen, String))
+                Dim strBinding As String = intBook.ToString("d" & intLen)
 
                 If bolFileld Then
 
@@ -1666,7 +1666,7 @@ LOOP_S02:
                 Next
 
                 Dim intPage As Integer = FormBasis.GetInteger(datVoter.Item("頁番号"))
-                Dim strPage As String = intPage.ToString(CType("d" & intLen, String))
+                Dim strPage As String = intPage.ToString("d" & intLen)
 
                 If bolFileld Then
 
@@ -1700,7 +1700,7 @@ LOOP_S02:
                 Next
 
                 Dim intLine As Integer = FormBasis.GetInteger(datVoter.Item("行番号"))
-                Dim strLine As String = intLine.ToString(CType("d" & intLen, String))
+                Dim strLine As String = intLine.ToString("d" & intLen)
 
                 If bolFileld Then
 
@@ -1789,13 +1789,13 @@ LOOP_S02:
                                 bolResult = strText.Length > 0
 
                             Case LabelItem.漢字氏名
-                                strText = CType(FormBasis.GetString(datVoter.Item("漢字氏名")), String).Trim
+                                strText = FormBasis.GetString(datVoter.Item("漢字氏名")).Trim
 
                             Case LabelItem.カナ氏名半角
-                                strText = StrConv(CType(FormBasis.GetString(datVoter.Item("カナ氏名")), String).Trim, VbStrConv.Narrow Or VbStrConv.Katakana)
+                                strText = StrConv(FormBasis.GetString(datVoter.Item("カナ氏名")).Trim, VbStrConv.Narrow Or VbStrConv.Katakana)
 
                             Case LabelItem.カナ氏名全角
-                                strText = StrConv(CType(FormBasis.GetString(datVoter.Item("カナ氏名")), String).Trim, VbStrConv.Wide Or VbStrConv.Katakana)
+                                strText = StrConv(FormBasis.GetString(datVoter.Item("カナ氏名")).Trim, VbStrConv.Wide Or VbStrConv.Katakana)
 
                             Case LabelItem.生年月日
                                 strText = GetDateIntJP(datVoter.Item("生年月日")).Trim   '[CodeChange1]
@@ -1821,7 +1821,7 @@ LOOP_S02:
 
                                 If drvInfo.Length > 0 Then
 
-                                    strText = CType(FormBasis.GetString(drvInfo(0).Item("投票事由T")), String).Trim
+                                    strText = FormBasis.GetString(drvInfo(0).Item("投票事由T")).Trim
 
                                 End If
                             Case LabelItem.投票区名
@@ -1834,7 +1834,7 @@ LOOP_S02:
 
                                 For intCnt2 As Integer = 0 To Mst性別.Length - 1 Step 1
 
-                                    If strCase = CType(Mst性別(intCnt2).Code, Integer) Then
+                                    If strCase = Mst性別(intCnt2).Code Then
 
                                         Select Case outputItem
 
@@ -1899,7 +1899,7 @@ LOOP_S02:
 
                                 If drvInfo.Length > 0 Then
 
-                                    strText = CType(FormBasis.GetString(drvInfo(0).Item("不在施設番号")), String)
+                                    strText = FormBasis.GetString(drvInfo(0).Item("不在施設番号"))
 
                                 Else
 
@@ -1924,7 +1924,7 @@ LOOP_S02:
 
                                 If drvInfo.Length > 0 Then
 
-                                    strText = CType(FormBasis.GetString(drvInfo(0).Item("不在施設番号T")), String)
+                                    strText = FormBasis.GetString(drvInfo(0).Item("不在施設番号T"))
 
                                 End If
 
@@ -1940,7 +1940,7 @@ LOOP_S02:
 
                                 If drvInfo.Length > 0 Then
 
-                                    strText = CType(FormBasis.GetString(drvInfo(0).Item("投票方法T")), String).Trim
+                                    strText = FormBasis.GetString(drvInfo(0).Item("投票方法T")).Trim
 
                                 End If
 
@@ -1948,7 +1948,7 @@ LOOP_S02:
 
                                 If drvInfo.Length > 0 Then
 
-                                    strText = CType(FormBasis.GetString(drvInfo(0).Item("カウンタ")), String).Trim
+                                    strText = FormBasis.GetString(drvInfo(0).Item("カウンタ")).Trim
 
                                 End If
 
@@ -1956,7 +1956,7 @@ LOOP_S02:
 
                                 If drvInfo.Length > 0 Then
 
-                                    strText = CType(FormBasis.GetString(drvInfo(0).Item("不在請求方法T")), String).Trim
+                                    strText = FormBasis.GetString(drvInfo(0).Item("不在請求方法T")).Trim
 
                                 End If
 
@@ -2061,7 +2061,7 @@ LOOP_S02:
 
             If IrregularBarcode Then
 
-                strBarcode = CType(FormBasis.GetString(datVoter.Item("バーコード")), String)
+                strBarcode = FormBasis.GetString(datVoter.Item("バーコード"))
 
             End If
 
@@ -2081,7 +2081,7 @@ LOOP_S02:
 
                             Case BarcodeItemKind.投票区コード
 
-                                Dim strDataDetail As String = CType(FormBasis.GetString(datVoter.Item("投票区コード")), String).Trim
+                                Dim strDataDetail As String = FormBasis.GetString(datVoter.Item("投票区コード")).Trim
 
                                 strData = strDataDetail.PadLeft(Mstバーコード書式(intLine).Length, CType("0", Char))
 
@@ -2111,7 +2111,7 @@ LOOP_S02:
 
                                 For intCnt2 As Integer = 0 To Mstバーコード名簿区分.Length - 1 Step 1
 
-                                    If intCode = CType(Mstバーコード名簿区分(intCnt2).Code, Integer) Then
+                                    If intCode = Mstバーコード名簿区分(intCnt2).Code Then
 
                                         strData = Mstバーコード名簿区分(intCnt2).Text
 

@@ -644,7 +644,7 @@ Public Class FormatValue
     ''' <remarks></remarks>
     Public Function ToJP(ByVal objDate As Object, ByRef strFormat As String, ByRef enmKind As EraNameTextKind) As String
 
-        Dim ret As String = ToJP(objDate, strFormat, CBool(enmKind = EraNameTextKind.NORMAL))
+        Dim ret As String = ToJP(objDate, strFormat, enmKind = EraNameTextKind.NORMAL)
 
         '現在最初の年号のみ実装
         If enmKind <> EraNameTextKind.NORMAL AndAlso strFormat.IndexOf("g"c) >= 0 Then

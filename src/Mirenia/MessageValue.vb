@@ -1371,7 +1371,7 @@ Public Class MessageValue
         Dim intValue As Integer = getInteger(objValue, intDefault)
         Dim kindValue As SoundKind
         Try
-            kindValue = CType(intValue, Integer)
+            kindValue = intValue
         Catch ex As Exception
             kindValue = intDefault
         End Try
@@ -1414,8 +1414,8 @@ Public Class MessageValue
         If value < 0 Then
             value = Integer.MinValue
         Else
-            value = Math.Max(CType(0, Integer), value)
-            value = Math.Min(CType(&HFFFFFF, Integer), value)
+            value = Math.Max(0, value)
+            value = Math.Min(&HFFFFFF, value)
         End If
 
         Return value

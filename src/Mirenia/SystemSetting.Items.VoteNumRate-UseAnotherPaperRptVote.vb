@@ -491,7 +491,7 @@ Partial Public Class SystemSetting
         If dtRecords.Length > 0 Then
             ' Kept as the raw number rather than True or False, and written back unchanged by the
             ' setter.
-            Me.mSubtractCountRetuen(1) = CType(GetInteger(dtRecords(0)("DataI")), Integer)
+            Me.mSubtractCountRetuen(1) = GetInteger(dtRecords(0)("DataI"))
         End If
         dtRecords = Nothing
     End Sub
@@ -513,7 +513,7 @@ Partial Public Class SystemSetting
         Dim dtRecords() As DataRow = tblGeneral.Select(strWhere)
         If dtRecords.Length > 0 Then
             ' Read as the raw number from the row WKZ10/201.
-            Me.mUseAnotherPaperRptVote(1) = CType(GetInteger(dtRecords(0)("DataI")), Integer)
+            Me.mUseAnotherPaperRptVote(1) = GetInteger(dtRecords(0)("DataI"))
         End If
         dtRecords = Nothing
     End Sub
