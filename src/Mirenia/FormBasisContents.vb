@@ -1313,7 +1313,7 @@ LOOP_S02:
         Select Case enmKind
             Case BarcodeItemKind.IRREGULAR
 
-                strResultSQL = strResultSQL & "d.[バーコード]=" & "'" & strCode.Replace("'", "''") & "'"
+                strResultSQL = strResultSQL & "d.[バーコード]='" & strCode.Replace("'", "''") & "'"
 
             Case BarcodeItemKind.投票区コード
 
@@ -1322,7 +1322,7 @@ LOOP_S02:
                     strDataDetail = strDataDetail.PadLeft(AppGlobal.System.PlacePollsCode, "0")
                 End If
 
-                strResultSQL = strResultSQL & "d.[投票区コード]=" & "'" & strDataDetail.Replace("'", "''") & "'"
+                strResultSQL = strResultSQL & "d.[投票区コード]='" & strDataDetail.Replace("'", "''") & "'"
 
             Case BarcodeItemKind.執行日西暦
 
@@ -1373,7 +1373,7 @@ LOOP_S02:
 
                         Case BarcodeItemKind.自治体コード
                         Case BarcodeItemKind.名簿区分
-                            strResultSQL = strResultSQL & "d.[名簿区分]=" & "'" & r_DATA.ToString & "'"
+                            strResultSQL = strResultSQL & "d.[名簿区分]='" & r_DATA.ToString & "'"
                         Case Else
                     End Select
 
