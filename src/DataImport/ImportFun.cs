@@ -82,8 +82,8 @@ namespace DataImport
             }
             else
             {
-                DataImportParm.FromPositionX = Convert.ToInt32(0);
-                DataImportParm.FromPositionY = Convert.ToInt32(0);
+                DataImportParm.FromPositionX = 0;
+                DataImportParm.FromPositionY = 0;
             }
 
             DataImportParm.PostFlag = _ini.ReadString("Card", "postflag", "1");

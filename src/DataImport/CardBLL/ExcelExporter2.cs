@@ -277,7 +277,7 @@ namespace DataImport.CardBLL
                 sheet0.SetRowHeight(i, 20.0);
                 // The id cell must hold an integer. Convert.ToInt32 throws on an empty or
                 // non-numeric cell, which stops the fill.
-                int transId = Convert.ToInt32(row.GetCellOrNull(findFirstRow).DisplayStringValue.ToString());
+                int transId = Convert.ToInt32(row.GetCellOrNull(findFirstRow).DisplayStringValue);
                 
                 // The id is matched against dt's transId column through a DataTable filter
                 // expression. Only the first match is used below.
@@ -294,7 +294,7 @@ namespace DataImport.CardBLL
                         string ss="";
                         // Every template caption must be a key in cols, or the dictionary lookup
                         // throws. The value is the dt column name to read.
-                        ss = cols[stitile.DisplayStringValue].ToString();
+                        ss = cols[stitile.DisplayStringValue];
                         object odata = TransIds[0][ss];
 
                         // The id column is left as the template had it.
@@ -638,7 +638,7 @@ namespace DataImport.CardBLL
             {
                 // Example for 28: shi = 27 / 26 = 1, giving "A"; then 28 - 26 + 64 = 66, giving
                 // "B".
-                int shi = (int)((number - 1) / 26);
+                int shi = (number - 1) / 26;
                 int i = shi + 64;
                 byte[] shiout = new byte[] { (byte)i };
                 string shistr = aSCIIEncoding.GetString(shiout);
