@@ -74,7 +74,7 @@ namespace Aspose.Cells
             _book = book;
         }
 
-        private static HorizontalAlignment H(TextAlignmentType t)
+        private static HorizontalAlignment ToNpoiHorizontal(TextAlignmentType t)
         {
             switch (t)
             {
@@ -85,7 +85,7 @@ namespace Aspose.Cells
             }
         }
 
-        private static VerticalAlignment V(TextAlignmentType t)
+        private static VerticalAlignment ToNpoiVertical(TextAlignmentType t)
         {
             switch (t)
             {
@@ -95,7 +95,7 @@ namespace Aspose.Cells
             }
         }
 
-        private static BorderStyle B(CellBorderType t)
+        private static BorderStyle ToNpoiBorder(CellBorderType t)
         {
             return t == CellBorderType.Thin ? BorderStyle.Thin : BorderStyle.None;
         }
@@ -106,12 +106,12 @@ namespace Aspose.Cells
             ICellStyle cs;
             if (_made.TryGetValue(sig, out cs)) return cs;
             XSSFCellStyle x = (XSSFCellStyle)_book.CreateCellStyle();
-            x.Alignment = H(s.HorizontalAlignment);
-            x.VerticalAlignment = V(s.VerticalAlignment);
-            x.BorderTop = B(s.Borders[BorderType.TopBorder].LineStyle);
-            x.BorderLeft = B(s.Borders[BorderType.LeftBorder].LineStyle);
-            x.BorderRight = B(s.Borders[BorderType.RightBorder].LineStyle);
-            x.BorderBottom = B(s.Borders[BorderType.BottomBorder].LineStyle);
+            x.Alignment = ToNpoiHorizontal(s.HorizontalAlignment);
+            x.VerticalAlignment = ToNpoiVertical(s.VerticalAlignment);
+            x.BorderTop = ToNpoiBorder(s.Borders[BorderType.TopBorder].LineStyle);
+            x.BorderLeft = ToNpoiBorder(s.Borders[BorderType.LeftBorder].LineStyle);
+            x.BorderRight = ToNpoiBorder(s.Borders[BorderType.RightBorder].LineStyle);
+            x.BorderBottom = ToNpoiBorder(s.Borders[BorderType.BottomBorder].LineStyle);
             if (!string.IsNullOrEmpty(s.Custom)) x.DataFormat = _book.CreateDataFormat().GetFormat(s.Custom);
             else if (s.Number != 0) x.DataFormat = (short)s.Number;
             if (s.Pattern == BackgroundType.Solid)
