@@ -463,7 +463,7 @@ Namespace Mirenia
                 calls.Add(New SetPropatyCall(AddressOf setAcceptAbsentDifferentAttr))
                 calls.Add(New SetPropatyCall(AddressOf setSystemNameKind))
                 calls.Add(New SetPropatyCall(AddressOf setActionLogFormat))
-                calls.Add(New SetPropatyCall(AddressOf setmBackgroundLogDirPath))
+                calls.Add(New SetPropatyCall(AddressOf setBackgroundLogDirPath))
             End If
 
             ' mSystemBefore chooses between two separate groups of settings: this block when it is

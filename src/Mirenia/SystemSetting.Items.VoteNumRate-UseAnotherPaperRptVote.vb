@@ -358,13 +358,13 @@ Partial Public Class SystemSetting
         End If
         dtRecords = Nothing
     End Sub
-    Private Function setmBackgroundLogDirPath(ByRef strComputerName As String, ByRef dbCommand() As DbCommand, ByRef intRetryCount As Integer) As Boolean
+    Private Function setBackgroundLogDirPath(ByRef strComputerName As String, ByRef dbCommand() As DbCommand, ByRef intRetryCount As Integer) As Boolean
         Dim strWhere As String = "" & _
             "[ID]=" & WKZn0 & " AND " & _
             "[CodeI]=6"
         Dim strColumns() As String = {"ID", "CodeI", "DataS"}
         Dim strValue() As String = {WKZn0, "6", GetSqlStringValue(Me.mBackgroundLogDirPath(1))}
-        setmBackgroundLogDirPath = ExecuteSql(dbCommand, intRetryCount, GetSqlTextForUpdateG(strColumns, strValue, strWhere), GetSqlTextForInsertG(strColumns, strValue), Nothing)
+        setBackgroundLogDirPath = ExecuteSql(dbCommand, intRetryCount, GetSqlTextForUpdateG(strColumns, strValue, strWhere), GetSqlTextForInsertG(strColumns, strValue), Nothing)
         strColumns = Nothing
         strValue = Nothing
     End Function
