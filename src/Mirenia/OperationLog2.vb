@@ -270,7 +270,7 @@ Partial Public Class OperationLog
     Public Sub SetFormInfo(ByVal pForm As Form)
 
         If UserID = "" Then Return
-        If TypeOf pForm Is MessageDialog Then Exit Sub  '228
+        If TypeOf pForm Is MessageDialog Then Exit Sub
 
         mCurrentInfo = getFormInfo(pForm)
 
@@ -1285,10 +1285,10 @@ Partial Public Class OperationLog
         If UserID = "" Then Return True
 
         Try
-            mLogInfo_OpePrint = pLogInfo.ShallowCopy  '229
+            mLogInfo_OpePrint = pLogInfo.ShallowCopy
             ' Only the copy kept for AddLog_Print loses the "不特定" person number. The notice entry
             ' itself uses pLogInfo as given.
-            If pLogInfo.PersonNumber = "不特定" Then mLogInfo_OpePrint.PersonNumber = "" '229
+            If pLogInfo.PersonNumber = "不特定" Then mLogInfo_OpePrint.PersonNumber = ""
 
             Return _AddLog(OP.OP_OpePrintNotice, pLogInfo.Sql, False, False, -1, "", False, pLogInfo, Nothing, True)
 

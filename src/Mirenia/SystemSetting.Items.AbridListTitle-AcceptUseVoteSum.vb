@@ -4,8 +4,6 @@ Namespace Mirenia
 Partial Public Class SystemSetting
     Inherits SettingBasis
 
-    '以下、ATS-440
-
     Private Function setAcceptHomeReadBarcode(ByRef strComputerName As String, ByRef dbCommand() As DbCommand, ByRef intRetryCount As Integer) As Boolean
         ' The ID and CodeI in whereText must equal the first two entries of colData. That keeps
         ' the update text and the insert text aimed at the same row. If they differ, the value is
