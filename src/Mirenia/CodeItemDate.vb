@@ -102,9 +102,7 @@ Public Class CodeItemDate
     Public Function Clone() As CodeItemDate
         ' The copy rebuilds its text from the current Code, so it can differ from this item's
         ' Text.
-        Dim newData As New CodeItemDate(Code, IsJP, Format)
-
-        Return newData
+        Return New CodeItemDate(Code, IsJP, Format)
     End Function
 
 

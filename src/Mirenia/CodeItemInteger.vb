@@ -133,9 +133,7 @@ Public Class CodeItemInteger
     ''' </summary>
     ''' <returns></returns>
     Public Function Clone() As CodeItemInteger
-        Dim newData As New CodeItemInteger(Text, Code, TextWithCode, Separate, Place)
-
-        Return newData
+        Return New CodeItemInteger(Text, Code, TextWithCode, Separate, Place)
     End Function
 
     ''' <summary>

@@ -140,9 +140,7 @@ Partial Public Class CodeItemString
     ''' </summary>
     ''' <returns></returns>
     Public Function Clone() As CodeItemString
-        Dim newData As New CodeItemString(Text, Code, CodeShow, TextWithCode, Separate)
-
-        Return newData
+        Return New CodeItemString(Text, Code, CodeShow, TextWithCode, Separate)
     End Function
 
     ''' <summary>

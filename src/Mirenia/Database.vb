@@ -200,8 +200,7 @@ Namespace Mirenia
                         If mSql Is Nothing Then
                             Return mMdb(DB_MAIN)
                         Else
-                            Dim io As IDatabaseOperate = mSql
-                            Return io
+                            Return mSql
                         End If
                 End Select
             End Get

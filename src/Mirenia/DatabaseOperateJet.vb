@@ -549,9 +549,7 @@ Friend Class DatabaseOperateJet :Implements IDatabaseOperate
     Public Function LikeHiphenNormalize(ByVal column As String, ByVal value As String) As String Implements IDatabaseOperate.LikeHiphenNormalize
         Dim cPatten As String = LikeHiphenNormalize(value)
         ' No quoting is added; the pattern is inserted into the SQL as given.
-        Dim strHiphen As String = column & " LIKE " & cPatten
-
-        Return strHiphen
+        Return column & " LIKE " & cPatten
     End Function
 
     ''' <summary>

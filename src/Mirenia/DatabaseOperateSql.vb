@@ -250,9 +250,7 @@ Namespace Mirenia
 				cmdCommand = CType(GetDataCommand(strSql), SqlCommand)
 
 				'該当クエリでデータを取得
-				Dim tbl As DataTable = GetDataTable(cmdCommand)
-
-				Return tbl
+				Return GetDataTable(cmdCommand)
 			Finally
 				' The Finally disposes the command on both success and failure; the returned table
 				' keeps the rows Fill loaded.

@@ -93,10 +93,7 @@ Public Class FormBasis
     ''' </summary>
     ''' <returns>アプリケーション名</returns>
     Protected Friend Function getSystemName() As String
-        Dim s As String
-        s = My.Resources.Title
-
-        Return s
+        Return My.Resources.Title
     End Function
 
     Public Property CloseBoxEnabled() As Boolean

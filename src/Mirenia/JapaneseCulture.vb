@@ -220,9 +220,7 @@ Public Class JapaneseCulture
     ''' <param name="pYearAD">西暦年</param>
     ''' <returns>戻り値 文字列としての和暦年番号</returns>
     Private Function yearADtoJP(ByVal pYearAD As Integer, ByVal pFirstYear As Integer) As String
-        Dim strYear As String = String.Empty
-        strYear = CStr(pYearAD - pFirstYear + 1)
-        Return strYear
+        Return CStr(pYearAD - pFirstYear + 1)
     End Function
 
     ''' <summary>

@@ -544,8 +544,7 @@ Public Class Login : Inherits FormBasis
 
     Private Function getMdbPath(pDbMainSub As Integer) As stMdbPath
         Dim dbck As System.Data.OleDb.OleDbConnectionStringBuilder = AppGlobal.DB.GetConnectionStringMdb(pDbMainSub, False)
-        Dim mdbPath As New stMdbPath(dbck.DataSource)
-        Return mdbPath
+        Return New stMdbPath(dbck.DataSource)
     End Function
 
     Private Sub valueInitializeHostHenkanFuzaiSeikyuKubun()

@@ -98,11 +98,7 @@ Public Class clsCommon
     ''' <param name="bytesData">ByteArry配列のByte情報</param>
     ''' <returns></returns>
     Public Shared Function ByteArryToStr(ByRef bytesData() As Byte) As String
-        Dim strRes As String = ""
-
-        strRes = System.Text.Encoding.GetEncoding(932).GetString(bytesData)
-
-        Return strRes
+        Return System.Text.Encoding.GetEncoding(932).GetString(bytesData)
 
     End Function
 
