@@ -78,6 +78,7 @@ Public MustInherit Class CDB
 
         blnReturn = True
         Try
+            objDbCommand.CommandTimeout = intCommandTimeout
             objValue = objDbCommand.ExecuteScalar
         Catch ex As Exception
             mstrエラー内容 = ex.Message
