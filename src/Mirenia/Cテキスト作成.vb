@@ -74,7 +74,7 @@ Public Class Cテキスト作成
     End Function
 
     ''' <summary>
-    ''' Doubles embedded quotes and wraps the field in quotes when it contains a quote or a comma,
+    ''' Doubles embedded quotes and wraps the field in quotes when it contains a quote, a comma or a line break,
     ''' e.g. 5"x becomes "5""x". A Nothing element throws here, outside any Try.
     ''' </summary>
     Private Function 文字列置き換え(ByVal str文字列 As String) As String
@@ -82,7 +82,7 @@ Public Class Cテキスト作成
 
         str行文字列 = str文字列.Replace("""", """""")
 
-        If str行文字列.IndexOf("""") >= 0 OrElse str行文字列.IndexOf(",") >= 0 Then
+        If str行文字列.IndexOf("""") >= 0 OrElse str行文字列.IndexOf(",") >= 0 OrElse str行文字列.IndexOf(vbCr) >= 0 OrElse str行文字列.IndexOf(vbLf) >= 0 Then
             str行文字列 = """" & str行文字列 & """"
         End If
 
