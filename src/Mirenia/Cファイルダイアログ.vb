@@ -78,6 +78,7 @@ Public Class Cファイルダイアログ
             ' The error is kept in strエラー情報, and the caller gets False, the same as a cancel.
             strエラー情報 = ex.Message
         Finally
+            dlgSave.Dispose()
         End Try
 
         Return (blnReturn)
@@ -125,6 +126,7 @@ Public Class Cファイルダイアログ
                 blnReturn = True
             End If
         End With
+        dlgOpen.Dispose()
         Return blnReturn
 
     End Function
