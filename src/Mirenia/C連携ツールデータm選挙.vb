@@ -181,6 +181,12 @@ Public Class C連携ツールデータm選挙
         sb.Append(" OR LEN(ISNULL(選挙投票名称, '')) > 20")
         sb.Append(" OR 選挙種別mst is null")
         sb.Append(" OR 名簿登録基準日IsDate < '1900/1/1'")
+        sb.Append(" OR 公示告示日IsDate < '1900/1/1'")
+        sb.Append(" OR 期日前投票開始年月日IsDate < '1900/1/1'")
+        sb.Append(" OR 不在者投票交付開始年月日IsDate < '1900/1/1'")
+        sb.Append(" OR 不在者投票交付終了年月日IsDate < '1900/1/1'")
+        sb.Append(" OR 在外選挙交付開始年月日IsDate < '1900/1/1'")
+        sb.Append(" OR 不在者投票受理開始年月日IsDate < '1900/1/1'")
         sb.Append(" ORDER BY RowNum")
         Return sb.ToString
     End Function
