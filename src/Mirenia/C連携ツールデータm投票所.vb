@@ -236,7 +236,7 @@ Public Class C連携ツールデータm投票所
         strSql.Append(", CASE WHEN (LEN(ISNULL(s.投票所住所_町字, '')) + LEN(ISNULL(s.投票所住所_番地号表記, ''))) <= 200 THEN 1 ELSE 0 END " & eLCols.投票所住所_町字_番地号表記_ok.ToString)
         strSql.Append(", s.投票所住所_方書")
         strSql.Append(", s.投票所電話番号")
-        strSql.Append(", " & sqlLogicalAnyString("s.投票所電話番号", eLCols.投票所電話番号_ok, eLens.投票所電話番号_f, True))
+        strSql.Append(", " & sqlLogicalAnyString("s.投票所電話番号", eLCols.投票所電話番号_ok, eLens.投票所電話番号_l, True))
         strSql.Append(", s.投票所案内図データ")
         strSql.Append(", s.投票所案内図データ_イメージデータパス")
         strSql.Append(", ISNULL(s.投票開始時刻, '') 投票開始時刻")
