@@ -86,6 +86,14 @@ Public Class C連携ツールデータt名簿
             pHasErr = True
         End If
     End Sub
+    Private Sub chkLogicalErrorRange(pCol As eCols, pLCol As eLCols, objDR As DbDataReader, str項目別エラー() As st取込エラー,
+                                ByRef pHasErr As Boolean, pMin As Long, pMax As Long)
+        Dim mValue As Long = CLng(CDB.NullToZero(objDR.Item("" & pLCol.ToString())))
+        If mValue < pMin OrElse mValue > pMax Then
+            str項目別エラー(pCol).blnデータ長オーバー = True
+            pHasErr = True
+        End If
+    End Sub
 
     ''' <summary>
     ''' 論理エラー有無を返す。
@@ -122,9 +130,20 @@ Public Class C連携ツールデータt名簿
         End If
 
         chkLogicalError(eCols.名簿番号, eLCols.名簿番号_ok, objDR, str項目別エラー, mHasError)
+        chkLogicalErrorMaster(eCols.転出先住所_確定_市区町村コード, eLCols.転出先住所_確定_市区町村コード_m, objDR, str項目別エラー, mHasError, cMaster_ng)
+        If CDB.IsNull(objDR.Item("投票区コード_m")) Then
+            str項目別エラー(eCols.投票区コード).bln項目コード未登録 = True
+            mHasError = True
+        End If
+        chkLogicalErrorRange(eCols.簿冊番号, eLCols.簿冊番号_n, objDR, str項目別エラー, mHasError, 0, 999)
+        chkLogicalErrorRange(eCols.名簿頁番号, eLCols.名簿頁番号_n, objDR, str項目別エラー, mHasError, 1, 99999)
+        chkLogicalErrorRange(eCols.名簿行番号, eLCols.名簿行番号_n, objDR, str項目別エラー, mHasError, 1, 99)
 
         '★日付項目を再チェック項目から外す ID343 案h29_0321_01
-        If CDB.NullToZero(objDR.Item(eLCols.生年月日_ok.ToString())) < 0 Then
+        If CDB.NullToZero(objDR.Item(eLCols.生年月日_ok.ToString())) = -2 Then
+            str項目別エラー(eCols.生年月日).bln日付形式不一致 = True
+            mHasError = True
+        ElseIf CDB.NullToZero(objDR.Item(eLCols.生年月日_ok.ToString())) < 0 Then
             str項目別エラー(eCols.生年月日).bln必須項目未設定 = True
             mHasError = True
         End If
@@ -459,6 +478,7 @@ Public Class C連携ツールデータt名簿
         dts.Append(" or " & eLCols.住所_町字コード_m.ToString() & " IS NULL")
         dts.Append(" or " & eLCols.転出先住所_確定_市区町村コード_m.ToString() & " = -1")
         dts.Append(" or " & eLCols.異動事由_m.ToString() & " IS NULL")
+        dts.Append(" or " & eLCols.選挙人名簿異動事由_m.ToString() & " IS NULL")
         dts.Append(" or " & eLCols.二重登録照会_移転先の名簿登録有無_m.ToString() & " IS NULL")
         dts.Append(" or " & eLCols.失権者フラグ_m.ToString() & " IS NULL")
         dts.Append(" or " & eLCols.特定資格登録者_m.ToString() & " IS NULL")
