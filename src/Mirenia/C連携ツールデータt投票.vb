@@ -179,6 +179,8 @@ Public Class C連携ツールデータt投票
             str項目別エラー(eCols.不在者投票_請求方法).bln項目コード未登録 = True
             blnRet = True
         End If
+        ' Likewise NULL when no DIC12 master row matched the 投票状態 code.
+        chkLogicalErrorFlag(eCols.投票状態, eLCols.投票状態_m, objDR, str項目別エラー, blnRet)
 
 
         Return blnRet
