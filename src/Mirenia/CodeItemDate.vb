@@ -123,9 +123,9 @@ Public Class CodeItemDate
         ' Date shows as "".
         If mCode > Date.MinValue AndAlso mCode < Date.MaxValue Then
             If AppGlobal.Format IsNot Nothing Then
-                ' AppGlobal.Format is reached only when mFormat is Nothing or empty. Any other
+                ' AppGlobal.Format is reached only when mFormat is not Nothing or empty. No
                 ' format, or no AppGlobal.Format, ends in Date.ToString().
-                If String.IsNullOrEmpty(mFormat) Then
+                If Not String.IsNullOrEmpty(mFormat) Then
                     If mIsJP Then
                         Return AppGlobal.Format.ToJP(mCode, mFormat)
                     Else
