@@ -13,6 +13,8 @@ Public Class ControlBasisLabel
     Private mUseFitFont As Boolean = True
     ''' <summary>フォント詰めする場合の基準になるフォント</summary>
     Private mFontBasis As Font = Nothing
+    ''' <summary>詰めのために作成したフォント</summary>
+    Private mFitFont As Font = Nothing
 
 
     ' ****************************************************************
@@ -45,16 +47,16 @@ Public Class ControlBasisLabel
     End Property
     ''' <summary>フォント取得（最大まで確認します）</summary>
     Private Function getFitBaseFont() As Font
-        ' Walk up the parents until a font differs from Control.DefaultFont. If the top is reached
-        ' still at the default, the default is used.
+        ' Walk up the parents until a font differs from Control.DefaultFont and is not the fitted
+        ' font. If the top is reached without one, the default is used.
         Dim fo As Font = Nothing
         Dim ctl As Control = Me
 
         Do While fo Is Nothing
-            If ctl.Font.Equals(Control.DefaultFont) = True Then
+            If ctl.Font.Equals(Control.DefaultFont) = True OrElse ctl.Font Is mFitFont Then
                 If ctl.Parent Is Nothing Then
                     ' DefaultFont のままだった場合
-                    fo = ctl.Font
+                    fo = Control.DefaultFont
                     Exit Do
                 Else
                     ctl = ctl.Parent
@@ -95,6 +97,13 @@ Public Class ControlBasisLabel
             ' enlarged.
             Dim newFont As New Font(mFontBasis.FontFamily, mFontBasis.Size * (Me.ClientRectangle.Width / sz.Width), mFontBasis.Unit)
             MyBase.Font = newFont
+            ' Font keeps its current object when the new one is equal, so only a font in use is kept.
+            If MyBase.Font Is newFont Then
+                If mFitFont IsNot Nothing Then mFitFont.Dispose()
+                mFitFont = newFont
+            Else
+                newFont.Dispose()
+            End If
         End If
 
     End Sub
