@@ -130,7 +130,7 @@ Namespace Mirenia
             Dim intCompare As Integer = 0
             If TypeOf obj Is ControlButtonMasterEditMenu Then
                 ' Sorts ascending by ItemCode. An object of any other type compares as equal.
-                intCompare = mItemCode - DirectCast(obj, ControlButtonMasterEditMenu).ItemCode
+                intCompare = mItemCode.CompareTo(DirectCast(obj, ControlButtonMasterEditMenu).ItemCode)
             End If
             Return intCompare
         End Function
