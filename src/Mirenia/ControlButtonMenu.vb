@@ -164,6 +164,8 @@ Namespace Mirenia
 
         Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
             MyBase.OnGotFocus(e)
+            mForeNormal = Me.ForeColor
+            mBackNormal = Me.BackColor
             mSelect = True
             setView()
         End Sub
@@ -198,8 +200,6 @@ Namespace Mirenia
         Private Sub setView()
             If mSelect Then
                 'フォーカス時
-                mForeNormal = Me.ForeColor
-                mBackNormal = Me.BackColor
                 ' Comparing with Nothing tests for the default Color. An unset colour leaves the
                 ' current one in place.
                 If mForeFocus <> Nothing Then MyBase.ForeColor = mForeFocus
@@ -219,12 +219,12 @@ Namespace Mirenia
             End If
             If mSelect Then
                 If Not blnSetImage Then MyBase.BackgroundImage = mSelectImage
-                If mSelectImage Is Nothing And mNormalImage IsNot Nothing Then
+                If Not blnSetImage And mSelectImage Is Nothing And mNormalImage IsNot Nothing Then
                     MyBase.BackgroundImage = mNormalImage
                 End If
             Else
                 If Not blnSetImage Then MyBase.BackgroundImage = mNormalImage
-                If mNormalImage Is Nothing And mSelectImage IsNot Nothing Then
+                If Not blnSetImage And mNormalImage Is Nothing And mSelectImage IsNot Nothing Then
                     MyBase.BackgroundImage = mSelectImage
                 End If
             End If
