@@ -17,7 +17,7 @@ Public Class ControlEditDataGridColorButtonCell
 
     ''' <summary>
     ''' This property shadows rather than overrides Value, so code holding the cell as a
-    ''' DataGridViewCell reaches the base Value and skips this conversion.
+    ''' DataGridViewCell reaches the base Value, which applies this conversion through SetValue.
     ''' </summary>
     Public Shadows Property Value As Object
         Get
@@ -57,6 +57,11 @@ Public Class ControlEditDataGridColorButtonCell
             val = COLOR_EMPTY_TEXT
         End If
         Return val
+    End Function
+
+    Protected Overrides Function SetValue(rowIndex As Integer, value As Object) As Boolean
+        setColorValue(value)
+        Return MyBase.SetValue(rowIndex, value)
     End Function
 
     Private Sub setColorValue(value As Object)
