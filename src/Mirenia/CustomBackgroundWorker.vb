@@ -44,7 +44,7 @@ Public Class CustomBackgroundWorker
         End If
 
         '出力先パス
-        Dim uploadpath As String = Path.Combine(saveDir, DateTime.Now.ToString("yyyyMMddHHmmss") & "_期日前当日投票システム_" & AppGlobal.User.UserID & ".zip")
+        Dim uploadpath As String = Path.Combine(uploaddir, DateTime.Now.ToString("yyyyMMddHHmmss") & "_期日前当日投票システム_" & AppGlobal.User.UserID & ".zip")
 
         e.Result = "処理完了"
     End Sub
