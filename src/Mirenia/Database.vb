@@ -2012,8 +2012,8 @@ Namespace Mirenia
 
             ' Every slot is preset to empty and False, so empty names and names not found report
             ' False.
-            ReDim strSchemaNames(strTableNames.Length)
-            ReDim bolHasTables(strTableNames.Length)
+            ReDim strSchemaNames(strTableNames.Length - 1)
+            ReDim bolHasTables(strTableNames.Length - 1)
             For i As Integer = 0 To strTableNames.Length - 1
                 strSchemaNames(i) = String.Empty
                 bolHasTables(i) = False
