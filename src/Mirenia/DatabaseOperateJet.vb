@@ -127,7 +127,7 @@ Friend Class DatabaseOperateJet :Implements IDatabaseOperate
                 If String.IsNullOrEmpty(pass) Then
                     strSql = "[" & dir & "]." & strSql
                 Else
-                    strSql = "[" & dir & ";PWD=" & pass & "]." & strSql
+                    strSql = "[MS Access;DATABASE=" & dir & ";PWD=" & pass & "]." & strSql
                 End If
             End If
         End If
