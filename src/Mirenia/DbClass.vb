@@ -155,6 +155,7 @@ Namespace Mirenia
                         mstrエラー内容 = .エラー内容
                     End If
                 End With
+                Dim blnRetA As Boolean = blnRet
 
                 With mobjエラーログB
                     blnRet = .テキスト１行出力(strLogMsg, True)
@@ -166,6 +167,7 @@ Namespace Mirenia
                         mstrエラー内容 = .エラー内容
                     End If
                 End With
+                blnRet = blnRet AndAlso blnRetA
             End If
 
             If (blnRet = False) Then
