@@ -120,7 +120,7 @@ Namespace Mirenia
                 Dim datCompare As ElectionData = CType(obj, ElectionData)
                 intCompare = Me.ExecuteDay.Subtract(datCompare.ExecuteDay).Days
                 If (intCompare = 0) Then
-                    intCompare = (Me.ID - datCompare.ID)
+                    intCompare = Me.ID.CompareTo(datCompare.ID)
                 End If
 
                 Return intCompare
