@@ -39,6 +39,7 @@ Public Class Encryption
                                 cryptStrm.Write(buffer, 0, size)
                                 totalBytesTransferred += size
                                 RaiseEventProgress_BytesRead(e, totalBytesTransferred)
+                                If e.Cancel Then Exit Do
                             Loop
                             logTime("end read")
                         End Using
@@ -60,7 +61,7 @@ Public Class Encryption
                 logTime("end encryptor.Dispose")
             End If
         End Try
-        RaiseEventProgress_Completed(e)
+        If Not e.Cancel Then RaiseEventProgress_Completed(e)
         Return totalBytesTransferred
     End Function
 
@@ -103,16 +104,22 @@ Public Class Encryption
                                 outFs.Write(buffer, 0, lenBuf)
                                 totalBytesTransferred += lenBuf
                                 RaiseEventProgress_BytesRead(e, totalBytesTransferred)
+                                If e.Cancel Then
+                                    esRet = enmEndState.Canceled
+                                    Exit Do
+                                End If
                             Loop
                         End Using
                     End Using
                 End Using
             End Using
-            esRet = enmEndState.Completed
+            If esRet <> enmEndState.Canceled Then esRet = enmEndState.Completed
         Catch ex As Exception
             Debug.WriteLine(Now.ToLongTimeString)
             Debug.WriteLine(ex.Message)
-            If ex.Message = "パディングは無効なので、削除できません。" Then
+            If esRet = enmEndState.Canceled Then
+                ' Closing a stream that was not read to the end can fail on its final block.
+            ElseIf TypeOf ex Is CryptographicException Then
                 esRet = enmEndState.PasswordNotMatch
             Else
                 Throw
