@@ -44,7 +44,7 @@ Namespace Mirenia
             If Me.MessageTitle IsNot Nothing Then ret &= ControlChars.NewLine & "表示タイトル" & ControlChars.Tab & Me.MessageTitle.Replace(ControlChars.NewLine, " ")
             If Me.MessageText IsNot Nothing Then ret &= ControlChars.NewLine & "表示本文" & ControlChars.Tab & Me.MessageText.Replace(ControlChars.NewLine, " ")
             If Me.ExMessage IsNot Nothing Then ret &= ControlChars.NewLine & "実行時エラー内容" & ControlChars.Tab & Me.ExMessage
-            If Me.ExMessage IsNot Nothing Then ret &= ControlChars.NewLine & "実行時エラー発生個所" & ControlChars.Tab & Me.ExStackTrace
+            If Me.ExStackTrace IsNot Nothing Then ret &= ControlChars.NewLine & "実行時エラー発生個所" & ControlChars.Tab & Me.ExStackTrace
             If Me.SqlCmdText IsNot Nothing Then ret &= ControlChars.NewLine & "SQLコマンド" & ControlChars.Tab & Me.SqlCmdText
             If Me.SqlCmdParameterName IsNot Nothing Then
                 If Me.SqlCmdParameterName.Length > 0 Then
