@@ -293,7 +293,7 @@ Public Class FormBasis
         Dim fs As System.IO.FileStream = Nothing
 
         Try
-            fs = IO.File.OpenWrite(filePath)
+            fs = IO.File.OpenRead(filePath)
         Catch ex As Exception
             ShowInformationBox(MessageID.PRINTINFファイル使用不可)
             Return False
@@ -2302,8 +2302,8 @@ Public Class FormBasis
             ' on it.
             LogBodyDataToCsv(strOperate, strFormat, strHeaderItemName, strHeaderValue)
 
-            'ファイルがまだ無い場合のみ項目名行を書き込む
-            If System.IO.File.Exists(GetLogFullPathFileName(strHeader, datNowDate, strFileDateFormat, strExt)) = False Then
+            'ファイルがまだ無い場合（設定情報が未取得の場合を含む）のみ項目名行を書き込む
+            If AppGlobal.System Is Nothing OrElse System.IO.File.Exists(GetLogFullPathFileName(strHeader, datNowDate, strFileDateFormat, strExt)) = False Then
                 Await OutputLog(strHeader, datNowDate, strFileDateFormat, strHeaderItemName, strExt)
             End If
             ' The value row is awaited after the header row, so the two writes never hold the file
