@@ -64,9 +64,9 @@ Public Class Login : Inherits FormBasis
         For i = 0 To My.Application.CommandLineArgs.Count - 1
             If My.Application.CommandLineArgs(i).Equals("DEBUG") Then
                 AppGlobal.RunDebug = True
-            ElseIf My.Application.CommandLineArgs(i).Equals("LOGINID") Then
+            ElseIf My.Application.CommandLineArgs(i).Equals("LOGINID") AndAlso i + 1 < My.Application.CommandLineArgs.Count Then
                 mLoginID = My.Application.CommandLineArgs(i + 1).ToString
-            ElseIf My.Application.CommandLineArgs(i).Equals("LOGINPSWD") Then
+            ElseIf My.Application.CommandLineArgs(i).Equals("LOGINPSWD") AndAlso i + 1 < My.Application.CommandLineArgs.Count Then
                 mLoginPSWD = My.Application.CommandLineArgs(i + 1).ToString
             ElseIf My.Application.CommandLineArgs(i).Equals("BACKUP_MDB") Then
                 ' The "d" format writes the enum as its number, not its name.
