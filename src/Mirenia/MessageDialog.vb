@@ -579,6 +579,7 @@ Public Class MessageDialog
         Me.MessageSource = Nothing
         Me.MessageSourceVisible = False
         Me.MessageIcon = Nothing
+        Me.MessageDetails = Nothing
         Me.Show()
     End Sub
     Public Shadows Sub Show(ByVal frmOwner As Form, ByRef strMsgText As String, ByRef icoIcon As Icon)
@@ -587,6 +588,7 @@ Public Class MessageDialog
         Me.MessageSource = Nothing
         Me.MessageSourceVisible = False
         Me.MessageIcon = icoIcon
+        Me.MessageDetails = Nothing
         Me.Show()
     End Sub
     Public Shadows Sub Show(ByVal frmOwner As Form, ByRef strMsgText As String, ByRef strMsgSource As String)
@@ -595,6 +597,7 @@ Public Class MessageDialog
         Me.MessageSource = strMsgSource
         Me.MessageSourceVisible = True
         Me.MessageIcon = Nothing
+        Me.MessageDetails = Nothing
         Me.Show()
     End Sub
     Public Shadows Sub Show(ByVal frmOwner As Form, ByRef strMsgText As String, ByRef strMsgSource As String, ByRef icoIcon As Icon)
@@ -603,6 +606,7 @@ Public Class MessageDialog
         Me.MessageSource = strMsgSource
         Me.MessageSourceVisible = True
         Me.MessageIcon = icoIcon
+        Me.MessageDetails = Nothing
         Me.Show()
     End Sub
 
@@ -612,6 +616,7 @@ Public Class MessageDialog
         Me.MessageSource = strMsgSource
         Me.MessageSourceVisible = True
         Me.MessageIcon = icoIcon
+        Me.MessageDetails = Nothing
         Me.CancelVisible = bolCancelShow
         ' The caller passes "focus Cancel", so it is inverted into FocusSetOk.
         Me.FocusSetOk = Not bolFocusCancel
@@ -625,6 +630,7 @@ Public Class MessageDialog
         Me.MessageSource = strMsgSource
         Me.MessageSourceVisible = True
         Me.MessageIcon = icoIcon
+        Me.MessageDetails = Nothing
         Me.CancelVisible = bolCancelShow
         Me.FocusSetOk = Not bolFocusCancel
         Me.Show()
@@ -883,6 +889,7 @@ Public Class MessageDialog
             TextDetails.TabIndex = 2
             TextDetails.TabStop = False
         End If
+        TextDetails.Font = mFontSource
 
         ' Initial bounds are 400 x 200. Show later widens it to the form, and the height stays
         ' 200.
