@@ -274,7 +274,7 @@ Public Class MessageDialogError
 
                 For i As Integer = 0 To (Me.mMessageDbCommand.Parameters.Count - 1)
                     clgText.SqlCmdParameterName(i) = Me.mMessageDbCommand.Parameters.Item(i).ParameterName
-                    clgText.SqlCmdParameterValue(i) = Me.mMessageDbCommand.Parameters.Item(i).Value.ToString
+                    clgText.SqlCmdParameterValue(i) = Convert.ToString(Me.mMessageDbCommand.Parameters.Item(i).Value)
                 Next
             End If
         End If
