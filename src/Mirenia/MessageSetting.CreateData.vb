@@ -152,6 +152,13 @@ Partial Public Class MessageSetting
                 End Try
             End If
         End If
+        If Not dataAdapter Is Nothing Then
+            For Each da As DbDataAdapter In dataAdapter
+                da.SelectCommand?.Dispose()
+                da.Dispose()
+            Next
+            dataAdapter = Nothing
+        End If
         If Not table Is Nothing Then
             table.Dispose()
             table = Nothing
