@@ -883,7 +883,7 @@ Partial Public Class OperationLog
         Return If(pFieldName.Trim = "", "", getString(pDataRow(pFieldName), "", pCharSizeMax, pUnicode).Replace("'", "''"))
     End Function
     Private Function valueLong(pDataRow As DataRow, pFieldName As String) As String
-        Return If(pFieldName.Trim <> "", GetLong(pDataRow(pFieldName)).ToString, "")
+        Return If(pFieldName.Trim <> "", GetLong((pDataRow(pFieldName))).ToString, "")
     End Function
 
     ''' <summary>
@@ -956,7 +956,7 @@ Partial Public Class OperationLog
                 Next
             End If
         Catch ex As Exception
-            If wErr IsNot Nothing Then
+            If wErr Is Nothing Then
                 wErr = ex
             End If
             wResult = False
