@@ -141,7 +141,13 @@ Partial Public Class OperationLog
                 Case DbType.AnsiString, DbType.AnsiStringFixedLength
                     wValue = AppGlobal.DB.GetSqlString(wValue, False)
                 Case DbType.Date, DbType.DateTime, DbType.Time, DbType.DateTime2, DbType.DateTimeOffset
-                    wValue = AppGlobal.DB.GetSqlDateTimeValue(CDate(wPrm.Value))
+                    If IsDBNull(wPrm.Value) Then
+                        wValue = "NULL"
+                    ElseIf IsDate(wPrm.Value) Then
+                        wValue = AppGlobal.DB.GetSqlDateTimeValue(CDate(wPrm.Value))
+                    Else
+                        wValue = AppGlobal.DB.GetSqlString(wValue, False)
+                    End If
             End Select
             ' Plain text replacement, so parameter names must not be prefixes of one another.
             pSql = pSql.Replace(wPrm.ParameterName, wValue)
