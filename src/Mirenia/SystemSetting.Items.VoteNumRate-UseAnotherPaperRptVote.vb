@@ -270,7 +270,7 @@ Partial Public Class SystemSetting
                 ' Integer division followed by the multiply keeps only the thousands: 2015 gives
                 ' 2000 (JP), and the remainder gives place 15. A value of 3000 or more matches no
                 ' case and leaves the previous kind and place as they were.
-                Select Case intSection \ 1000 * 1000
+                Select Case (intSection \ 1000) * 1000
                     Case 1000
                         Me.mAcceptExecuteDay(1) = AcceptExecuteDayKind.GG
                         Me.mAcceptPlaceExecuteDay(1) = intPlace
