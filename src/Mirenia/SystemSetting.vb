@@ -607,10 +607,10 @@ Partial Public Class SystemSetting
                 values(2) = If(row.IsNull(key.ValueColumn), "NULL", row(key.ValueColumn).ToString())
                 ' The update and insert texts are both passed so ExecuteSql can perform an
                 ' update-or-insert for this ID and CodeI pair.
-                result = ExecuteSql(dbCommand, intRetryCount, _
+                If Not ExecuteSql(dbCommand, intRetryCount, _
                                     GetSqlTextForUpdateG(columns, values, String.Format(whereFormat, key.ID, key.CodeI)), _
                                     GetSqlTextForInsertG(columns, values), _
-                                    Nothing)
+                                    Nothing) Then result = False
             End If
         Next
         columns = Nothing
@@ -662,10 +662,10 @@ Partial Public Class SystemSetting
                 values.Add(If(row.IsNull(key.ValueColumn), "NULL", valueText))
                 Dim columnArray As String() = columns.ToArray()
                 Dim valueArray As String() = values.ToArray()
-                result = ExecuteSql(dbCommand, intRetryCount, _
+                If Not ExecuteSql(dbCommand, intRetryCount, _
                                     GetSqlTextForUpdateS(columnArray, valueArray, String.Format(whereFormat, key.c_id)), _
                                     GetSqlTextForInsertS(columnArray, valueArray), _
-                                    Nothing)
+                                    Nothing) Then result = False
             End If
         Next
         columns = Nothing
