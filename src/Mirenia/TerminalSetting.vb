@@ -1100,7 +1100,7 @@ Public Class TerminalSetting
         Dim rowData() As DataRow = tblGeneral.Select("[ID]=" & WKUn1 & " AND [CodeI]=2")
         Dim intIndex As Integer = getIndex(rowData)
         If intIndex >= 0 Then
-            mUseTerminalPluralWard(1) = (GetInteger(rowData(0)("DataI")) = 1)
+            mUseTerminalPluralWard(1) = (GetInteger(rowData(intIndex)("DataI")) = 1)
         End If
     End Sub
     Private Function setUseTerminalPluralWard(ByRef strComputerName As String, ByRef dbCommand() As System.Data.Common.DbCommand, ByRef intRetryCount As Integer) As Boolean
@@ -1127,7 +1127,7 @@ Public Class TerminalSetting
 
         Dim intIndex As Integer = getIndex(rowData)
         If intIndex >= 0 Then
-            mBA7NCooperation(1) = (GetInteger(rowData(0)("DataI")) = 1)
+            mBA7NCooperation(1) = (GetInteger(rowData(intIndex)("DataI")) = 1)
         End If
     End Sub
     Private Function setBA7NCooperation(ByRef strComputerName As String, ByRef dbCommand() As System.Data.Common.DbCommand, ByRef intRetryCount As Integer) As Boolean
@@ -1177,7 +1177,7 @@ Public Class TerminalSetting
             ' A shared row is never overwritten. It becomes a new row for this terminal with the
             ' upper-cased name. AcceptChanges comes first because SetAdded works only on an
             ' Unchanged row.
-            If generalRow.IsNull("設定端末") And Not String.IsNullOrEmpty(strComputerName) Then
+            If (generalRow.IsNull("設定端末") OrElse String.IsNullOrEmpty(generalRow.Field(Of String)("設定端末"))) And Not String.IsNullOrEmpty(strComputerName) Then
                 generalRow.AcceptChanges()
                 generalRow.SetAdded()
                 generalRow.SetField(Of String)("設定端末", strComputerName.ToUpper)
@@ -1236,7 +1236,7 @@ Public Class TerminalSetting
         Dim rowData() As DataRow = tblGeneral.Select("[ID]=" & WKUn1 & " AND [CodeI]=5")
         Dim intIndex As Integer = getIndex(rowData)
         If intIndex >= 0 Then
-            mUseHakenKun(1) = GetString(rowData(0)("DataS"))
+            mUseHakenKun(1) = GetString(rowData(intIndex)("DataS"))
         End If
     End Sub
     Private Function setHakken(ByRef strComputerName As String, ByRef dbCommand() As System.Data.Common.DbCommand, ByRef intRetryCount As Integer) As Boolean
@@ -1357,11 +1357,13 @@ Public Class TerminalSetting
     Private Sub getAcceptRestrictBefore(ByRef tblGeneral As DataTable)
         Dim rowData() As DataRow = tblGeneral.Select("[ID]='WKU11' AND [CodeI]=110")
         Dim intIndex As Integer = getIndex(rowData)
-        ' DataS is not read back, so both checkbox flags always come out True when a row exists.
+        ' DataS holds both checkbox flags: '1' is accept-vote only, '2' is check-list only, and any
+        ' other value gives both True.
         If intIndex >= 0 Then
             mAcceptRestrictBefore(1) = GetInteger(rowData(intIndex)("DataI"))
-            mCheckListBefore(1) = True
-            mAcceptVoteBefore(1) = True
+            Dim strWard As String = GetString(rowData(intIndex)("DataS")).Trim
+            mCheckListBefore(1) = Not strWard.Equals("1")
+            mAcceptVoteBefore(1) = Not strWard.Equals("2")
         End If
     End Sub
     Private Function setAcceptRestrictBefore(ByRef strComputerName As String, ByRef dbCommand() As System.Data.Common.DbCommand, ByRef intRetryCount As Integer) As Boolean
