@@ -544,7 +544,7 @@ Public Class UserAccount
         Next
 
         If mRestrictPowerUser Is Nothing Then
-            mRestrictPowerUserIndex = {CONTENTS_INDEX_POWERUSER, CONTENTS_INDEX_POWERUSER + 10, CONTENTS_INDEX_POWERUSER + 18, CONTENTS_INDEX_POWERUSER + 11, CONTENTS_INDEX_POWERUSER + 12, CONTENTS_INDEX_POWERUSER + 13, CONTENTS_INDEX_POWERUSER + 14, CONTENTS_INDEX_POWERUSER + 15, CONTENTS_INDEX_POWERUSER + 16, CONTENTS_INDEX_POWERUSER + 20, CONTENTS_INDEX_POWERUSER + 21, CONTENTS_INDEX_POWERUSER + 22, CONTENTS_INDEX_POWERUSER + 23, CONTENTS_INDEX_POWERUSER + 24, CONTENTS_INDEX_POWERUSER + 30}
+            mRestrictPowerUserIndex = {CONTENTS_INDEX_POWERUSER, CONTENTS_INDEX_POWERUSER + 10, CONTENTS_INDEX_POWERUSER + 18, CONTENTS_INDEX_POWERUSER + 11, CONTENTS_INDEX_POWERUSER + 12, CONTENTS_INDEX_POWERUSER + 13, CONTENTS_INDEX_POWERUSER + 14, CONTENTS_INDEX_POWERUSER + 15, CONTENTS_INDEX_POWERUSER + 16, CONTENTS_INDEX_POWERUSER + 20, CONTENTS_INDEX_POWERUSER + 21, CONTENTS_INDEX_POWERUSER + 22, CONTENTS_INDEX_POWERUSER + 23, CONTENTS_INDEX_POWERUSER + 24, CONTENTS_INDEX_POWERUSER + 30, CONTENTS_INDEX_POWERUSER + 17}
             ReDim mRestrictPowerUser(mRestrictPowerUserIndex.Length - 1)                 ' パワーユーザーの制限情報
         End If
         For n As Integer = 0 To mRestrictPowerUser.Length - 1
@@ -668,9 +668,6 @@ Public Class UserAccount
                     Case CONTENTS_INDEX_GUESTUSER + 202
                         mRestrictGuestUser(n) = CType(datRow("R入場券返戻一括"), Integer)
 
-                    Case CONTENTS_INDEX_MASTER + 200
-                        mRestrictMaster(n) = CType(datRow("Rメモ"), Boolean)
-
                 End Select
             End If
         Next
@@ -754,13 +751,13 @@ Public Class UserAccount
                 ' 初期値が制限なしの時のみ制御
                 Select Case mRestrictMasterIndex(n)
                     Case CONTENTS_INDEX_MASTER
-                        mRestrictMaster(n) = ((CByte(CType(datRow("R情報修正"), Boolean)) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
+                        mRestrictMaster(n) = ((CType(datRow("R情報修正"), Integer) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
                     Case CONTENTS_INDEX_MASTER + 1
-                        mRestrictMaster(n) = ((CByte(CType(datRow("R情報修正"), Boolean)) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
+                        mRestrictMaster(n) = ((CType(datRow("R情報修正"), Integer) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
                     Case CONTENTS_INDEX_MASTER + 2
-                        mRestrictMaster(n) = ((CByte(CType(datRow("R情報修正"), Boolean)) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
+                        mRestrictMaster(n) = ((CType(datRow("R情報修正"), Integer) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
                     Case CONTENTS_INDEX_MASTER + 3
-                        mRestrictMaster(n) = ((CByte(CType(datRow("R情報修正"), Boolean)) And 16) = 16)
+                        mRestrictMaster(n) = ((CType(datRow("R情報修正"), Integer) And 16) = 16)
 
                     Case CONTENTS_INDEX_MASTER + 4
                     Case CONTENTS_INDEX_MASTER + 5
@@ -770,13 +767,13 @@ Public Class UserAccount
                     Case CONTENTS_INDEX_MASTER + 9
 
                     Case CONTENTS_INDEX_MASTER + 10
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rマスタ登録"), Boolean)) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
+                        mRestrictMaster(n) = ((CType(datRow("Rマスタ登録"), Integer) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
                     Case CONTENTS_INDEX_MASTER + 11
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rマスタ登録"), Boolean)) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
+                        mRestrictMaster(n) = ((CType(datRow("Rマスタ登録"), Integer) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
                     Case CONTENTS_INDEX_MASTER + 12
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rマスタ登録"), Boolean)) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
+                        mRestrictMaster(n) = ((CType(datRow("Rマスタ登録"), Integer) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
                     Case CONTENTS_INDEX_MASTER + 13
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rマスタ登録"), Boolean)) And 16) = 16)
+                        mRestrictMaster(n) = ((CType(datRow("Rマスタ登録"), Integer) And 16) = 16)
 
                     Case CONTENTS_INDEX_MASTER + 14
                     Case CONTENTS_INDEX_MASTER + 15
@@ -786,24 +783,24 @@ Public Class UserAccount
                     Case CONTENTS_INDEX_MASTER + 19
 
                     Case CONTENTS_INDEX_MASTER + 20
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rホスト連携"), Boolean)) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
+                        mRestrictMaster(n) = ((CType(datRow("Rホスト連携"), Integer) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
                     Case CONTENTS_INDEX_MASTER + 21
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rホスト連携"), Boolean)) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
+                        mRestrictMaster(n) = ((CType(datRow("Rホスト連携"), Integer) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
                     Case CONTENTS_INDEX_MASTER + 22
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rホスト連携"), Boolean)) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
+                        mRestrictMaster(n) = ((CType(datRow("Rホスト連携"), Integer) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
                     Case CONTENTS_INDEX_MASTER + 23
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rホスト連携"), Boolean)) And 16) = 16)
+                        mRestrictMaster(n) = ((CType(datRow("Rホスト連携"), Integer) And 16) = 16)
                     Case CONTENTS_INDEX_MASTER + 24
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rホスト連携"), Boolean)) And 32) = 32)
+                        mRestrictMaster(n) = ((CType(datRow("Rホスト連携"), Integer) And 32) = 32)
 
                     Case CONTENTS_INDEX_MASTER + 30
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rサーバー管理"), Boolean)) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
+                        mRestrictMaster(n) = ((CType(datRow("Rサーバー管理"), Integer) And RESTRICT_SEARCH) = RESTRICT_SEARCH)
                     Case CONTENTS_INDEX_MASTER + 31
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rサーバー管理"), Boolean)) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
+                        mRestrictMaster(n) = ((CType(datRow("Rサーバー管理"), Integer) And RESTRICT_ACCEPT) = RESTRICT_ACCEPT)
                     Case CONTENTS_INDEX_MASTER + 32
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rサーバー管理"), Boolean)) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
+                        mRestrictMaster(n) = ((CType(datRow("Rサーバー管理"), Integer) And RESTRICT_CANCEL) = RESTRICT_CANCEL)
                     Case CONTENTS_INDEX_MASTER + 33
-                        mRestrictMaster(n) = ((CByte(CType(datRow("Rサーバー管理"), Boolean)) And 16) = 16)
+                        mRestrictMaster(n) = ((CType(datRow("Rサーバー管理"), Integer) And 16) = 16)
 
                     Case CONTENTS_INDEX_MASTER + 100
                         mRestrictMaster(n) = CType(datRow("Rバーコード設計"), Boolean)
@@ -827,6 +824,9 @@ Public Class UserAccount
 
                     Case CONTENTS_INDEX_MASTER + 107
                         mRestrictMaster(n) = CType(datRow("R端末情報登録"), Boolean)
+
+                    Case CONTENTS_INDEX_MASTER + 200
+                        mRestrictMaster(n) = CType(datRow("Rメモ"), Boolean)
 
                 End Select
             End If
