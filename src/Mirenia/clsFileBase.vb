@@ -71,7 +71,7 @@ Public Class clsFileBase
         End If
 
 
-        dlg.Filter = "INIファイル(*.ini)|*.ini"         ' フィルタ
+        dlg.Filter = filter                             ' フィルタ
         dlg.FilterIndex = 0                             ' フィルタの検索インデックス
 
         dlg.Title = "保存先のファイルを選択してください"   ' ダイアログのタイトル
