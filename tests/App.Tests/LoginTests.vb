@@ -122,10 +122,14 @@ Public Class LoginTests
         s.OutputOpeLogToDB = True
         s.HasYubinDeliveryEnd = True
         s.SaveSetting(AppGlobal.DB)
+        ' The execute-day setting is saved by an administrator only: JP (2000) plus place 15.
+        Scalar("INSERT INTO [汎用マスタ] ([ID], [CodeI], [DataI], [DataS]) VALUES ('WKZ00', 7, 2015, '日前')")
         Dim r As New SystemSetting
         r.GetSetting(AppGlobal.DB)
         Assert.True(r.OutputOpeLogToDB)
         Assert.True(r.HasYubinDeliveryEnd)
+        Assert.Equal(AcceptExecuteDayKind.JP, r.AcceptExecuteDay)
+        Assert.Equal(15, r.AcceptPlaceExecuteDay)
         Assert.Equal(1, CInt(Scalar("SELECT [DataI] FROM [汎用マスタ] WHERE [ID]='WKU00' AND [CodeI]=37")))
     End Sub
 
