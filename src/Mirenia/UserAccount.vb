@@ -384,7 +384,7 @@ Public Class UserAccount
     '**********************************
     ' ログイン処理
     '**********************************
-    Public Sub Login(ByRef strUserID As String, ByRef strPassword As String, ByRef dbOperate As Database, ByRef bolPasswordOmit As Boolean)
+    Public Sub Login(ByRef strUserID As String, ByRef strPassword As String, ByRef dbOperate As Database, ByRef bolPasswordCheck As Boolean)
 
         Logout()
 
@@ -443,7 +443,7 @@ Public Class UserAccount
             If i < 0 Then
                 strMessage = "指定されたユーザーIDは登録されていません。"
                 exDb = New ExceptionCommon(strMessage)
-            ElseIf bolPasswordOmit = True And DirectCast(dt.Rows(i)("パスワード"), String).Equals(strPassword) = False Then
+            ElseIf bolPasswordCheck = True And DirectCast(dt.Rows(i)("パスワード"), String).Equals(strPassword) = False Then
                 strMessage = "パスワードが違います。"
                 exDb = New ExceptionCommon(strMessage)
             Else
