@@ -139,7 +139,7 @@ Public Class C連携ツールデータt名簿
         chkLogicalErrorRange(eCols.名簿頁番号, eLCols.名簿頁番号_n, objDR, str項目別エラー, mHasError, 1, 99999)
         chkLogicalErrorRange(eCols.名簿行番号, eLCols.名簿行番号_n, objDR, str項目別エラー, mHasError, 1, 99)
 
-        '★日付項目を再チェック項目から外す ID343 案h29_0321_01
+        '★日付項目を再チェック項目から外す
         If CDB.NullToZero(objDR.Item(eLCols.生年月日_ok.ToString())) = -2 Then
             str項目別エラー(eCols.生年月日).bln日付形式不一致 = True
             mHasError = True
@@ -470,7 +470,7 @@ Public Class C連携ツールデータt名簿
         dts.Append(" or " & eLCols.転出先住所_確定_郵便番号_ok.ToString() & " <> 1")
         dts.Append(" or " & eLCols.名簿番号_ok.ToString() & " <> 1")
 
-        '★日付項目を再チェック項目から外す ID343 案h29_0321_01
+        '★日付項目を再チェック項目から外す
         dts.Append(" or " & eLCols.生年月日_ok.ToString() & " < 0")
         dts.Append(" or " & eLCols.登録日_ok.ToString() & " = -2")
         ' マスタ
