@@ -88,7 +88,7 @@ Public Class C連携ツールデータt名簿
     End Sub
     Private Sub chkLogicalErrorRange(pCol As eCols, pLCol As eLCols, objDR As DbDataReader, str項目別エラー() As st取込エラー,
                                 ByRef pHasErr As Boolean, pMin As Long, pMax As Long)
-        Dim mValue As Long = CLng(CDB.NullToZero(objDR.Item("" & pLCol.ToString())))
+        Dim mValue As Long = CDB.NullToZero(objDR.Item("" & pLCol.ToString()))
         If mValue < pMin OrElse mValue > pMax Then
             str項目別エラー(pCol).blnデータ長オーバー = True
             pHasErr = True
