@@ -1177,7 +1177,7 @@ Public Class TerminalSetting
             ' A shared row is never overwritten. It becomes a new row for this terminal with the
             ' upper-cased name. AcceptChanges comes first because SetAdded works only on an
             ' Unchanged row.
-            If (generalRow.IsNull("設定端末") OrElse String.IsNullOrEmpty(generalRow.Field(Of String)("設定端末"))) And Not String.IsNullOrEmpty(strComputerName) Then
+            If String.IsNullOrEmpty(generalRow.Field(Of String)("設定端末")) And Not String.IsNullOrEmpty(strComputerName) Then
                 generalRow.AcceptChanges()
                 generalRow.SetAdded()
                 generalRow.SetField(Of String)("設定端末", strComputerName.ToUpper)
