@@ -196,12 +196,14 @@ INNER JOIN commodity b ON  a.code = b.code AND a.barcode <> b.MAIN_BARCODE";
         /// </summary>
         public static string GetItemPrice()
         {
-            // This returns the same columns and rows as GetItemBar, not any price column.
             return @"SELECT 
-a.CODE AS  item_no,
-a.barcode AS item_barcode
-FROM comm_barcode a
-INNER JOIN commodity b ON  a.code = b.code AND a.barcode <> b.MAIN_BARCODE";
+a.CODE AS item_no,
+IFNULL(a.costprice,0) AS in_price,
+IFNULL(a.batchprice,0) AS base_price,
+IFNULL(a.price,0) AS sale_price,
+IFNULL(a.memprice,0) AS vip_price
+FROM commodity a
+WHERE a.state <> '删除'";
         }
         /// <summary>
         /// 智慧海取商品供应商关系

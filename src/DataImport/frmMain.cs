@@ -17,7 +17,7 @@ namespace DataImport
     {
         public string _oper = "";
 
-        // Kind → txt name (as frmZtExcel names it) and query. ItemSup's name carries branch_no.
+        // Kind → txt name (as frmZtExcel names it) and query. ItemSup's and ItemPrice's names carry branch_no.
         private static readonly Dictionary<string, string[]> Kinds = new Dictionary<string, string[]>
         {
             { "CardInfo", new[] { "会员信息档案", Import_zh.GetVipInfo() } },
@@ -31,6 +31,7 @@ namespace DataImport
             { "Item", new[] { "商品档案", Import_zh.GetItems() } },
             { "ItemBar", new[] { "副条码档案", Import_zh.GetItemBar() } },
             { "ItemSup", new[] { "供货资格档案", Import_zh.GetItemSup() } },
+            { "ItemPrice", new[] { "门店价格档案", Import_zh.GetItemPrice() } },
         };
 
         public frmMain(string oper)
@@ -51,7 +52,7 @@ namespace DataImport
             {
                 return _oper + " 没有智慧海取数SQL，未生成文件";
             }
-            string name = Kinds[_oper][0] + (_oper == "ItemSup" ? DataImportParm.branch_no : "") + ".txt";
+            string name = Kinds[_oper][0] + (_oper == "ItemSup" || _oper == "ItemPrice" ? DataImportParm.branch_no : "") + ".txt";
             string conn = new IniHelper(DataImportParm.IniFile).ReadString("Card", "zh_conn", "");
             DataTable dt = new DataTable();
             using (MySqlDataAdapter da = new MySqlDataAdapter(Kinds[_oper][1], conn))

@@ -264,9 +264,6 @@ namespace DataImport
             else
             {
                 ImportLog.LogInfo(Returns);
-                // Returns is cleared before cancelling. FormClosing then turns an empty Returns
-                // into "1".
-                Returns = "";
                 FunCan();
             }
             #endregion
@@ -719,8 +716,8 @@ namespace DataImport
         private void frmZtExcel_FormClosing(object sender, FormClosingEventArgs e)
         {
 
-            // Closing with an empty Returns reports "1", which covers both a plain close and the
-            // failure path in OpenInit.
+            // Closing with an empty Returns reports "1"; the failure paths in OpenInit keep their
+            // text.
             if (Returns == "")
             {
                 Returns = "1";

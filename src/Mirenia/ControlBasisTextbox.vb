@@ -59,6 +59,7 @@ Namespace Mirenia
         Private mUseFitFont As Boolean = True
         ''' <summary>フィットチェック用元基本フォント</summary>
         Private mFontBasis As Font = Nothing    'フォント自動調整時に必要な基本フォント
+        Private mFitFont As Font = Nothing
 
         '/// その他の変数定義部
 
@@ -386,6 +387,8 @@ Namespace Mirenia
                                 intIndex = CHARS_P_SOUND_BASE.IndexOf(chrBefore)
                                 If intIndex >= 0 Then chrSonant = CHARS_P_SOUND.Chars(intIndex)
                         End Select
+                        ' A character with no voiced form takes no mark either, so the mark is dropped.
+                        If chrSonant = ChrW(0) Then Return
 
                         Dim strBefore As String = String.Empty
                         ' The text is rebuilt from the part before the preceding character, the
@@ -410,9 +413,10 @@ Namespace Mirenia
                     MyBase.WndProc(m)
 
                     '濁点や半濁点の処理
-                    If chrOldChar <> evnPress.KeyChar Then
+                    If chrOldChar <> evnPress.KeyChar AndAlso (CHARS_SONANT & CHARS_P_SOUND).IndexOf(evnPress.KeyChar) < 0 Then
                         ' Narrowing a voiced kana keeps only the first character (ガ becomes ｶ), so
-                        ' the mark is sent as a second WM_CHAR to complete ｶﾞ.
+                        ' the mark is sent as a second WM_CHAR to complete ｶﾞ. Widening to the
+                        ' other script (ガ becomes が) keeps the mark and sends none.
                         If CHARS_SONANT.IndexOf(chrOldChar) >= 0 Then
                             m.WParam = New IntPtr(&HFF9E)
                             MyBase.WndProc(m)
@@ -425,9 +429,10 @@ Namespace Mirenia
                     Return
 
                 Case &H302 'WM_PASTE
-                    ' Paste is intercepted only when PermitChars is set. Otherwise the base
-                    ' control pastes the clipboard text without IME conversion.
-                    If Not String.IsNullOrEmpty(mPermitChars) Then
+                    ' Paste is intercepted only when PermitChars is set and the box is editable.
+                    ' Otherwise the base control pastes the clipboard text without IME
+                    ' conversion, or refuses it when read-only.
+                    If Not String.IsNullOrEmpty(mPermitChars) AndAlso Not Me.ReadOnly Then
                         OnSendPaste(New EventArgs)
                         Return
                     End If
@@ -441,11 +446,12 @@ Namespace Mirenia
         ''' <summary>標準フォントを元に、自動的にフィットさせる。</summary>
         Private Function getFitBaseFont() As Font
             ' Walks up the parent chain to the first control whose font differs from
-            ' Control.DefaultFont. If none differs, the top-most control's font is used.
+            ' Control.DefaultFont and is not the fitted font. If none differs, the top-most
+            ' control's font is used.
             Dim fntResult As Font = Nothing
             Dim ctlTarget As Control = Me
             Do Until fntResult IsNot Nothing
-                If ctlTarget.Font.Equals(Control.DefaultFont) Then
+                If ctlTarget.Font.Equals(Control.DefaultFont) OrElse ctlTarget.Font Is mFitFont Then
                     If ctlTarget.Parent Is Nothing Then
                         fntResult = ctlTarget.Font
                     Else
@@ -609,6 +615,8 @@ Namespace Mirenia
                                         mFontBasis.Size * (Me.ClientRectangle.Width / szTextSize.Width),
                                         mFontBasis.Unit)
             MyBase.Font = fitFont
+            ' Font keeps its current object when the new one is equal, so only a font in use is kept.
+            If MyBase.Font Is fitFont Then mFitFont = fitFont
 
             '再描画のための文字選択制御
             Dim intSelectionStart As Integer = Me.SelectionStart

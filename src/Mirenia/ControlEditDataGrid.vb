@@ -143,7 +143,7 @@ Public Class ControlEditDataGrid
         'カラーダイアログの表示
         If DlgColor.ShowDialog(Me) = DialogResult.OK Then
             '必要なら行を増やす
-            If Me.Rows(e.RowIndex).IsNewRow Then Me.Rows.Add()
+            If Me.Rows(e.RowIndex).IsNewRow Then colorCell = DirectCast(Me.Rows(Me.Rows.Add()).Cells(e.ColumnIndex), ControlEditDataGridColorButtonCell)
 
             '色を設定
             colorCell.Color = DlgColor.Color

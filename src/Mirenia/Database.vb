@@ -2172,8 +2172,9 @@ Namespace Mirenia
                 cmdInsert = Me.GetDataCommand()
 
                 ' Each database is handled in its own transaction and its own try block. A failure
-                ' rolls back only that database; the others still commit. Commands, transactions
-                ' and results share the same index i.
+                ' rolls back that database and ends the call with its exception; the databases
+                ' before it have already committed. Commands, transactions and results share the
+                ' same index i.
                 For i As Integer = 0 To transactions.Length - 1
                     Dim dt As DataTable = Nothing
                     Dim tran_affected As Integer = 0
@@ -2226,13 +2227,11 @@ Namespace Mirenia
                         If pTransactions Is Nothing Then transactions(i).Commit()
 
                     Catch ex As Exception
-                        ' The exception is swallowed after the rollback, and this also rolls back
-                        ' a transaction the caller passed in. The loop continues with the next
-                        ' database.
-                        transactions(i).Rollback()
+                        ' Only a transaction made here is rolled back; the caller's is left to the
+                        ' caller, who gets the exception.
+                        If pTransactions Is Nothing Then transactions(i).Rollback()
+                        Throw
                     Finally
-                        ' A PersonLock is added even after a failure. Its table can then be
-                        ' Nothing and its count 0.
                         prslt.Add(New PersonLock(tran_affected, dt))
                         If cmdSelect IsNot Nothing Then cmdSelect(i).Dispose()
                         If cmdInsert IsNot Nothing Then cmdInsert(i).Dispose()

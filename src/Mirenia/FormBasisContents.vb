@@ -2162,7 +2162,7 @@ LOOP_S02:
                             ShowErrorBox(AppGlobal.User, "バーコードに変換できない値が設定されています。↓次の値は指定された範囲に桁数を整えることができません。↓" & Mstバーコード項目(intLine).ToString & "(" & strData & ")")
                             strData = Nothing
                             strBarcode = String.Empty
-                            Exit For
+                            Return strBarcode
 
                         End If
 

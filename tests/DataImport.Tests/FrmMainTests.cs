@@ -71,6 +71,15 @@ namespace DataImport.Tests
         }
 
         [Fact]
+        public void ItemPricesCarryEachItemsPrices()
+        {
+            var price = Run("ItemPrice", "门店价格档案.txt").Single(r => r["item_no"] == "1001");
+            Assert.Equal("2.50", price["in_price"]);
+            Assert.Equal("3.50", price["sale_price"]);
+            Assert.Equal("3.20", price["vip_price"]);
+        }
+
+        [Fact]
         public void MembersBalanceIsCardMoneyLessCashierChange()
         {
             var rows = Run("CardInfo", "会员信息档案.txt");

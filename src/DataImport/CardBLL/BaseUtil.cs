@@ -46,7 +46,7 @@ namespace DataImport.CardBLL
             double v = 0;
             try
             {
-                if (data.ToString().Contains("E+") || data.ToString().Contains("E-")) { v = 0; }
+                if (data.ToString().Contains("E+") || data.ToString().Contains("E-")) { v = double.Parse(data.ToString(), System.Globalization.NumberStyles.Float); }
                 else { v = Convert.ToDouble(data); }
 
             }
@@ -115,8 +115,7 @@ namespace DataImport.CardBLL
             retdata = 0;
             try
             {
-                // Scientific notation is rejected with false and retdata left at 0, matching
-                // VarToDouble above.
+                // Scientific notation is rejected with false and retdata left at 0.
                 if (data.ToString().Contains("E+") || data.ToString().Contains("E-")) { retdata = 0; return false; }
                 retdata = Convert.ToDouble(data);
                 return true;
